@@ -1297,8 +1297,8 @@ Public Class Bars3Cal3
     ''' Applies uniform member loads per unit length along local y (PnormYB), z (PnormZB) and x
     ''' (Ptang). Half of w·L goes to each end as a global vector. For Ntype 2 the ends also get
     ''' opposite moments of w·L²/12. Example: w = 2, L = 3 gives 3 at each end and moments of 1.5.
-    ''' The same end values are assigned, not added, to the Bar arrays, so this must run before
-    ''' WeightLoad, which adds to them.
+    ''' The same end values are added to the Bar arrays, as WeightLoad adds its own, so a second
+    ''' record on the same member adds to the first.
     ''' </summary>
     Private Sub HLoadSet()
         '   2-3.表面分布荷重の処理
@@ -1323,8 +1323,8 @@ Public Class Bars3Cal3
                 Tf(kk + 2) = Tf(kk + 2) + p2
                 Tf(kk + 3) = Tf(kk + 3) + p3
             Next j
-            BarYShear(ie, 1) = -coee2
-            BarYShear(ie, 2) = -coee2
+            BarYShear(ie, 1) = BarYShear(ie, 1) - coee2
+            BarYShear(ie, 2) = BarYShear(ie, 2) - coee2
             If Ntype = 2 Then
                 coee1 = coee2 * RlenBar(ie) / 6.0#
                 p1 = coee1 * CosZBar(ie, 1)
@@ -1341,8 +1341,8 @@ Public Class Bars3Cal3
                     Tf(kk + 5) = Tf(kk + 5) + p2
                     Tf(kk + 6) = Tf(kk + 6) + p3
                 Next j
-                BarZMoment(ie, 1) = -coee1
-                BarZMoment(ie, 2) = coee1
+                BarZMoment(ie, 1) = BarZMoment(ie, 1) - coee1
+                BarZMoment(ie, 2) = BarZMoment(ie, 2) + coee1
             End If
             coee2 = 0.5 * PnormZB(i) * RlenBar(ie)
             p1 = coee2 * CosZBar(ie, 1)
@@ -1354,8 +1354,8 @@ Public Class Bars3Cal3
                 Tf(kk + 2) = Tf(kk + 2) + p2
                 Tf(kk + 3) = Tf(kk + 3) + p3
             Next j
-            BarZShear(ie, 1) = -coee2
-            BarZShear(ie, 2) = -coee2
+            BarZShear(ie, 1) = BarZShear(ie, 1) - coee2
+            BarZShear(ie, 2) = BarZShear(ie, 2) - coee2
             If Ntype = 2 Then
                 ' The minus sign is needed because a load along local z gives end moments about
                 ' local y with the opposite sense to a local-y load about z.
@@ -1374,8 +1374,8 @@ Public Class Bars3Cal3
                     Tf(kk + 5) = Tf(kk + 5) + p2
                     Tf(kk + 6) = Tf(kk + 6) + p3
                 Next j
-                BarYMoment(ie, 1) = -coee1
-                BarYMoment(ie, 2) = coee1
+                BarYMoment(ie, 1) = BarYMoment(ie, 1) - coee1
+                BarYMoment(ie, 2) = BarYMoment(ie, 2) + coee1
             End If
             coee2 = 0.5 * Ptang(i) * RlenBar(ie)
             p1 = coee2 * CosXBar(ie, 1)
@@ -1387,8 +1387,8 @@ Public Class Bars3Cal3
                 Tf(kk + 2) = Tf(kk + 2) + p2
                 Tf(kk + 3) = Tf(kk + 3) + p3
             Next j
-            BarForce(ie, 1) = coee2
-            BarForce(ie, 2) = -coee2
+            BarForce(ie, 1) = BarForce(ie, 1) + coee2
+            BarForce(ie, 2) = BarForce(ie, 2) - coee2
         Next i
     End Sub
 
@@ -1462,11 +1462,11 @@ Public Class Bars3Cal3
                     End If
                 End If
             Next j
-            BarYShear(ie, 1) = -coee8(1)
-            BarYShear(ie, 2) = -coee8(2)
+            BarYShear(ie, 1) = BarYShear(ie, 1) - coee8(1)
+            BarYShear(ie, 2) = BarYShear(ie, 2) - coee8(2)
             If KindElem(ie) > 1 Then
-                BarZMoment(ie, 1) = -coee3
-                BarZMoment(ie, 2) = coee4
+                BarZMoment(ie, 1) = BarZMoment(ie, 1) - coee3
+                BarZMoment(ie, 2) = BarZMoment(ie, 2) + coee4
             End If
             Select Case KindElem(ie)
                 Case 3
@@ -1514,11 +1514,11 @@ Public Class Bars3Cal3
                     End If
                 End If
             Next j
-            BarZShear(ie, 1) = -coee8(1)
-            BarZShear(ie, 2) = -coee8(2)
+            BarZShear(ie, 1) = BarZShear(ie, 1) - coee8(1)
+            BarZShear(ie, 2) = BarZShear(ie, 2) - coee8(2)
             If KindElem(ie) > 1 Then
-                BarYMoment(ie, 1) = -coee3
-                BarYMoment(ie, 2) = coee4
+                BarYMoment(ie, 1) = BarYMoment(ie, 1) - coee3
+                BarYMoment(ie, 2) = BarYMoment(ie, 2) + coee4
             End If
 
             coee2 = 0.5 * Ptang(i) * RlenBar(ie)
@@ -1531,8 +1531,8 @@ Public Class Bars3Cal3
                 Tf(kk + 2) = Tf(kk + 2) + coee4
                 Tf(kk + 3) = Tf(kk + 3) + coee5
             Next j
-            BarForce(ie, 1) = coee2
-            BarForce(ie, 2) = -coee2
+            BarForce(ie, 1) = BarForce(ie, 1) + coee2
+            BarForce(ie, 2) = BarForce(ie, 2) - coee2
 
         Next i
     End Sub
@@ -2888,7 +2888,7 @@ label_16:
                         Tf(kk) = Tf(kk) + sgn * pa(j1)
                         If j1 < 3 Then
                             For j2 = j1 + 1 To 3
-                                kb = kk + j2 - 1
+                                kb = kk + j2 - j1
                                 ka = Idiag(kb) - kb + kk
                                 Tk(ka) = Tk(ka) - qa(j1) * cosu(j2)
                             Next j2
@@ -3074,14 +3074,13 @@ label_120:
             End If
 
             j = 0
-            ' The level and vertical tests read the undeformed chord in aval2. The angles use the
-            ' deformed chord in aval1.
-            If aval2(3) = 0.0# Then
+            ' The level and vertical tests and the angles all read the deformed chord in aval1.
+            If aval1(3) = 0.0# Then
                 sbuf(2) = 0.0F
             Else
                 ' For a vertical chord the azimuth is fixed at 0, and j = 1 skips its calculation
                 ' below.
-                If aval2(1) = 0.0# And aval2(2) = 0.0# Then
+                If aval1(1) = 0.0# And aval1(2) = 0.0# Then
                     sbuf(2) = phase
                     j = 1
                     sbuf(3) = 0.0F
@@ -3473,7 +3472,7 @@ label_120:
         Dim myFont As New System.Drawing.Font("ＭＳ ゴシック", 9)
         Dim myBrush As New System.Drawing.SolidBrush(System.Drawing.Color.Black)
         Dim str1, str2 As String
-        Dim j, ic, ie, k, k9, ncv, kv, kd, kvar, kj As Integer
+        Dim j, ic, ie, k, k9, ncv, kv, kd, kvar, kj, kp As Integer
         Dim ncba, mb As Integer
         Dim uf1, uf2, dlt1, zt As Single, zp As Single
         Dim de1, de2, de3, dkd As Double, kel As Double, xx1 As Double, xabs As Double
@@ -3583,7 +3582,9 @@ label_120:
             ProgressBar1.Value = CInt(100.0F * zp / Fw2)
 
             '  2-5.条件の設定
-            If Nbound > 0 Then
+            ' The first round captures the loads at every restrained equation, before any RestCond
+            ' moves K·u of a prescribed value into them; the second round imposes the values.
+            For kp = 1 To 2
                 For j = 1 To Nbound
                     If Ntype < 3 Then
                         kj = Ndim * (Kcomp(Nrest(j)) - 1)
@@ -3602,15 +3603,17 @@ label_120:
                         If Jdirect(j, kd) > 0 Then
                             de3 = Vdirect(j, kd)
                             kvar = kj + kd
-                            ' Captures the load at the restrained equation before RestCond
-                            ' overwrites Tf(kvar) with the prescribed value. ForceCalc2 later
-                            ' subtracts this load from K·u to get the reaction.
-                            Fdirect(j, kd) = Tf(kvar)
-                            Call RestCond(kvar, mb, de3)
+                            ' ForceCalc2 later subtracts the captured load from K·u to get the
+                            ' reaction.
+                            If kp = 1 Then
+                                Fdirect(j, kd) = Tf(kvar)
+                            Else
+                                Call RestCond(kvar, mb, de3)
+                            End If
                         End If
                     Next kd
                 Next j
-            End If
+            Next kp
 
             '  2-7.計算１
             Call Solver1()

@@ -1399,7 +1399,7 @@ Module Bars3Com
     ''' </summary>
     Private Sub DistComp(ByRef ic As Integer, ByVal k1 As Integer, ByVal k2 As Integer)
         Dim n1, n2, n3, n4 As Integer
-        Dim alpha, dy, rl1, rl2, beta, dist2, epsb, xm, ym, zm As Single
+        Dim alpha, dy, rl1, rl2, beta, dist2, xm, ym, zm As Single
         Dim xs1(2) As Single
         Dim xs2(2) As Single
         Dim ys1(2) As Single
@@ -1427,7 +1427,7 @@ Module Bars3Com
             rl1 = rl2
         End If
         rl1 = 0.0001 * Math.Sqrt(rl1)
-        CrosPoint(alpha, beta, epsb, xs1, ys1, xs2, ys2)
+        CrosPoint(alpha, beta, rl1, xs1, ys1, xs2, ys2)
         If alpha >= 0 Then
             Dim w1 As Single = 1 - alpha
             ' Builds the model point at the crossing. The Rlenmodel offset in Y and the Eyeh
@@ -1806,11 +1806,11 @@ Module Bars3Com
     End Sub
 
     ''' <summary>
-    ''' Returns fxx up to its first dot, so a dot earlier in the path, such as in a folder name,
-    ''' cuts the name there. Without a dot, fxx is returned whole.
+    ''' Returns fxx up to its last dot, so only the extension is cut. Without a dot, fxx is returned
+    ''' whole.
     ''' </summary>
     Public Sub FileName(ByVal fxx As String, ByRef fxb As String)
-        Dim i As Integer = InStr(fxx, ".")
+        Dim i As Integer = InStrRev(fxx, ".")
         If i > 0 Then
             fxb = Left(fxx, i - 1)
             Exit Sub
@@ -2494,14 +2494,14 @@ Module Bars3Com
 
     ''' <summary>
     ''' Maintains the recent-files list. UFileA(0) holds the file to add; slots 1 to 6 hold the
-    ''' list, newest first. If the file already sits in slots 2 to 6, the entries above it move down
+    ''' list, newest first. If the file already sits in slots 1 to 6, the entries above it move down
     ''' one and cover the old copy. Otherwise everything moves down and slot 6 drops out. Either way
     ''' the new file ends up in slot 1, and then the list is saved.
     ''' </summary>
     Public Sub UFileAddA()
         Dim i As Integer
         Dim kfound As Integer = 0
-        For i = 2 To 6
+        For i = 1 To 6
             If UFileA(i) = UFileA(0) Then
                 For j As Integer = i - 1 To 0 Step -1
                     UFileA(j + 1) = UFileA(j)

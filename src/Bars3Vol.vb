@@ -125,9 +125,6 @@ Public Class Bars3Vol
         ' Column 4 of the material row times the bar length gives this element's contribution.
         Gbuf = DataMat(MAt, 4) * Leng
 
-        ' Both additions are intentional as written, so the volume grows by 2 × Gbuf per element
-        ' while the moments below add Gbuf only once.
-        vbuf = vbuf + Gbuf
         vbuf = vbuf + Gbuf
 
         rmxv = rmxv + Gbuf * XG
