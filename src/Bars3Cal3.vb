@@ -3034,7 +3034,7 @@ label_120:
     ''' </summary>
     Private Sub VCosCalc2()
         Dim c3 As Single, cosw As Single
-        Dim aval1(3) As Single, aval2(3) As Single, sbuf(4) As Single
+        Dim aval1(3) As Single, sbuf(4) As Single
         Dim phase As Single, fact As Single, rt As Single
         Dim rcose As Single
         Dim i, j, js As Integer, k1, k2 As Integer
@@ -3047,9 +3047,6 @@ label_120:
             aval1(1) = Xdata(k2) - Xdata(k1)
             aval1(2) = Ydata(k2) - Ydata(k1)
             aval1(3) = Zdata(k2) - Zdata(k1)
-            For i = 1 To 3
-                aval2(i) = aval1(i)
-            Next i
             '   2-1.附加条件による付加変位を加えて長さを計算する
             If Ntype < 3 Then
                 k1 = Ndim * (Kcomp(k1) - 1)

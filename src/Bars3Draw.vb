@@ -44,7 +44,8 @@ Public Class Bars3Draw
     ''' </summary>
     Private Sub ModelDraw()
         Dim i, ie As Integer
-        Dim xsd(), ysd() As Single
+        Dim xsd() As Single = Nothing
+        Dim ysd() As Single = Nothing
         Dim colorx As Color
         Dim bmp As New Bitmap(PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height)
         Dim gr As Graphics = Graphics.FromImage(bmp)
