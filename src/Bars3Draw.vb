@@ -143,22 +143,24 @@ Public Class Bars3Draw
         Call ModelDraw()
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+    ''' <summary>
+    ''' Lets the user pick the file of a box, starting from the name in it.
+    ''' </summary>
+    Private Sub FileSelect(ByVal filter As String, ByVal box As TextBox)
         KfileOK = 0
-        OpenFileDialog1.Filter = "すべてのファイル(*.*)|*.*|データファイル(*.dat)|*.dat"
+        OpenFileDialog1.Filter = "すべてのファイル(*.*)|*.*|" & filter
         OpenFileDialog1.FilterIndex = 2
-        OpenFileDialog1.FileName = TextBox1.Text
+        OpenFileDialog1.FileName = box.Text
         OpenFileDialog1.ShowDialog()
-        If KfileOK > 0 Then TextBox1.Text = OpenFileDialog1.FileName
+        If KfileOK > 0 Then box.Text = OpenFileDialog1.FileName
+    End Sub
+
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        Call FileSelect("データファイル(*.dat)|*.dat", TextBox1)
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        KfileOK = 0
-        OpenFileDialog1.Filter = "すべてのファイル(*.*)|*.*|計算結果ファイル(*.rep)|*.rep"
-        OpenFileDialog1.FilterIndex = 2
-        OpenFileDialog1.FileName = TextBox2.Text
-        OpenFileDialog1.ShowDialog()
-        If KfileOK > 0 Then TextBox2.Text = OpenFileDialog1.FileName
+        Call FileSelect("計算結果ファイル(*.rep)|*.rep", TextBox2)
     End Sub
 
     ''' <summary>
