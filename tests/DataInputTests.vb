@@ -1,9 +1,12 @@
 ''' <summary>Data input: Bars3Dat1 and the grid editor Bars3Dat2 it opens.</summary>
 Public Class DataInputTests
 
-    Private Shared Function OpenDat1(ByVal ui As Ui, ByVal file As String) As Bars3Dat1
+    ''' <summary>
+    ''' Opens Bars3Dat1 from the menu with files as the recent list, and opens the newest.
+    ''' </summary>
+    Private Shared Function OpenDat1(ByVal ui As Ui, ByVal ParamArray files As String()) As Bars3Dat1
         Dim menu As Bars3Menu = ui.Menu()
-        Bars3Com.UFileA(1) = file
+        files.CopyTo(Bars3Com.UFileA, 1)
         menu.Button1.PerformClick()
         Dim dat1 As Bars3Dat1 = Ui.Find(Of Bars3Dat1)()
         dat1.ComboBox1.SelectedIndex = 0
@@ -70,11 +73,7 @@ Public Class DataInputTests
         Dim file As String = Ui.Data("twobars.dat")
         Dim list As String() = {file, "f", "e", "d", "c", "b"}
         Using ui As New Ui
-            Dim menu As Bars3Menu = ui.Menu()
-            list.CopyTo(Bars3Com.UFileA, 1)
-            menu.Button1.PerformClick()
-            Dim dat1 As Bars3Dat1 = Ui.Find(Of Bars3Dat1)()
-            dat1.ComboBox1.SelectedIndex = 0
+            Dim dat1 As Bars3Dat1 = OpenDat1(ui, list)
             Assert.Equal(list, Bars3Com.UFileA.Skip(1))
             Assert.Equal(list, dat1.ComboBox1.Items.Cast(Of String)())
             Assert.Equal(list, IO.File.ReadAllLines(Path.Combine(Bars3Com.DirOpen, "Bars3UFileA.tmp")))
