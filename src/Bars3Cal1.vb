@@ -27,6 +27,7 @@ Public Class Bars3Cal1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim num, kh As Integer
         Dim StF As IO.StreamReader
+        Dim StW As IO.StreamWriter
 
         ' The ordinary calculation is one pass; the other two repeat up to NKmax passes until the
         ' change falls below EpsCalc.
@@ -67,6 +68,15 @@ Public Class Bars3Cal1
         If num > 0 Then Exit Sub
         Call VCosCalc(kh)
         If kh = 1 Then Exit Sub
+        ' The result file is opened the same way before Bars3Cal3 writes it, so a path that
+        ' cannot be written is reported here, where another can be given.
+        Try
+            StW = New IO.StreamWriter(Fy)
+            StW.Close()
+        Catch
+            MsgBox("計算結果ファイルが開けません！", MsgBoxStyle.OkOnly, "オープンエラー")
+            Exit Sub
+        End Try
         Call TmpFileOut()
         Dim FBars3Cal3 = New Bars3Cal3
         FBars3Cal3.ShowDialog()

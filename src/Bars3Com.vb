@@ -104,8 +104,9 @@ Module Bars3Com
     Public Sub AdjustRatio(ByRef ratio As Single)
         Dim k As Integer
         Dim rb As Single = 0.05F / ratio
-        ' The displacement is already at least 5% of the model size, so it is drawn unscaled.
-        If rb < 1.0 Then
+        ' The displacement is already at least 5% of the model size, or it is zero and rb is
+        ' infinite, so it is drawn unscaled.
+        If rb < 1.0 Or Single.IsInfinity(rb) Then
             ratio = 1
             Exit Sub
         End If
@@ -376,25 +377,29 @@ Module Bars3Com
     ''' <summary>
     ''' Loads nodal displacements from a results file. It skips to the displacement-output header
     ''' line, skips one more line, then reads Npoint comma-separated rows. Fields 1 to 3 go into
-    ''' tfbuf(i, 1..3), and field 0 is not read.
+    ''' tfbuf(i, 1..3), and field 0 is not read. A file without the header line or with fewer rows
+    ''' throws, and the file is closed either way.
     ''' </summary>
     Public Sub CfileDispU(ByVal fxx As String, ByRef tfbuf(,) As Single)
         Dim aline As String
         Dim i, j As Integer
         Dim sr As New StreamReader(fxx)
-        Do
+        Try
+            Do
+                aline = sr.ReadLine()
+            Loop While aline <> "＊＊ 変位等の出力 ＊＊" And aline IsNot Nothing
             aline = sr.ReadLine()
-        Loop While aline <> "＊＊ 変位等の出力 ＊＊"
-        aline = sr.ReadLine()
-        Dim abuf() As String
-        For i = 1 To Npoint
-            aline = sr.ReadLine()
-            abuf = aline.Split(","c)
-            For j = 1 To 3
-                tfbuf(i, j) = CSng(abuf(j))
+            Dim abuf() As String
+            For i = 1 To Npoint
+                aline = sr.ReadLine()
+                abuf = aline.Split(","c)
+                For j = 1 To 3
+                    tfbuf(i, j) = CSng(abuf(j))
+                Next
             Next
-        Next
-        sr.Close()
+        Finally
+            sr.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -1017,190 +1022,192 @@ Module Bars3Com
     ''' Next come the title and eleven "label,value" lines in fixed order. Section header lines are
     ''' read and discarded. A missing line makes Split throw NullReferenceException, and a short
     ''' line makes indexing throw IndexOutOfRangeException; either leaves the model partly loaded.
+    ''' The file is closed in every case.
     ''' </summary>
     Public Sub DfileInputU(ByVal fxx As String)
         Dim ib, i, j, ie, im, ip, k, h As Integer
         Dim sr As New StreamReader(fxx)
-        Dim abuf() As String = sr.ReadLine().Split(","c)
-        If abuf(0) <> "プログラム名" Then
-            MsgBox("本ソフトのUTF-8データファイルとは違います！", MsgBoxStyle.OkOnly, "データエラー")
-            sr.Close()
-            Exit Sub
-        End If
-        If abuf(1) <> "Bars3D" Then
-            MsgBox("データファイルが違います！", MsgBoxStyle.OkOnly, "データエラー")
-            sr.Close()
-            Exit Sub
-        End If
-        Title = sr.ReadLine()
-        abuf = sr.ReadLine().Split(","c)
-        Ntype = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Npoint = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nelem = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nbound = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nmat = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nforce = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nsurf = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Nspring = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        KindGrav = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Ndim = CInt(abuf(1))
-        abuf = sr.ReadLine().Split(","c)
-        Mprop = CInt(abuf(1))
-        ' ReDim discards all previous model arrays, so the counts above must already be read.
-        ' KindElem is sized even when Ntype is below 3, and then stays all zero.
-        ReDim KindElem(Nelem)
-        ReDim NNelem(Nelem, 2)
-        ReDim NumMat(Nelem)
-        ReDim CosYBar(Nelem, 3)
-        ReDim AngleYBar(Nelem)
-        ReDim Xdata(Npoint)
-        ReDim Ydata(Npoint)
-        ReDim Zdata(Npoint)
-        ReDim Nrest(Nbound)
-        ReDim Jdirect(Nbound, 6)
-        ReDim Vdirect(Nbound, 6)
-        ReDim DataMat(Nmat, Mprop)
-        ReDim KPforce(Nforce)
-        ReDim Force(Nforce, 6)
-        ReDim KEsurf(Nsurf)
-        ReDim PnormYB(Nsurf)
-        ReDim PnormZB(Nsurf)
-        ReDim Ptang(Nsurf)
-        ReDim KPspring(Nspring, 2)
-        ReDim Cspring(Nspring, 3)
-        ReDim Fspring(Nspring, 3)
-        sr.ReadLine()
-        ' Ntype below 3 has no element-kind column, so the material number is field 1 instead of
-        ' field 2.
-        If Ntype < 3 Then
-            For ie = 1 To Nelem
-                abuf = sr.ReadLine().Split(","c)
-                NumMat(ie) = CInt(abuf(1))
-                For k = 1 To 2
-                    NNelem(ie, k) = CInt(abuf(k + 1))
-                Next
-                AngleYBar(ie) = CSng(abuf(4))
-            Next
-        Else
-            For ie = 1 To Nelem
-                abuf = sr.ReadLine().Split(","c)
-                KindElem(ie) = CInt(abuf(1))
-                NumMat(ie) = CInt(abuf(2))
-                For k = 1 To 2
-                    NNelem(ie, k) = CInt(abuf(k + 2))
-                Next
-                AngleYBar(ie) = CSng(abuf(5))
-            Next
-        End If
-        sr.ReadLine()
-        For ip = 1 To Npoint
+        Try
+            Dim abuf() As String = sr.ReadLine().Split(","c)
+            If abuf(0) <> "プログラム名" Then
+                MsgBox("本ソフトのUTF-8データファイルとは違います！", MsgBoxStyle.OkOnly, "データエラー")
+                Exit Sub
+            End If
+            If abuf(1) <> "Bars3D" Then
+                MsgBox("データファイルが違います！", MsgBoxStyle.OkOnly, "データエラー")
+                Exit Sub
+            End If
+            Title = sr.ReadLine()
             abuf = sr.ReadLine().Split(","c)
-            Xdata(ip) = CSng(abuf(1))
-            Ydata(ip) = CSng(abuf(2))
-            Zdata(ip) = CSng(abuf(3))
-        Next
-        If Nbound > 0 Then
-            ' The length of the support header selects the layout. A header shorter than 10
-            ' characters means the older layout: one line with the node in field 3, then one line
-            ' holding X, Y, Z in groups of four fields (flag at offset 1, value at offset 3), plus
-            ' a third line for rotations when Ndim > 3. A longer header, as DfileOutU writes,
-            ' means one line per support: number, node, then flag and value pairs in fields 2k and
-            ' 2k+1.
-            If Len(sr.ReadLine()) < 10 Then
-                For ib = 1 To Nbound
+            Ntype = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Npoint = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nelem = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nbound = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nmat = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nforce = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nsurf = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Nspring = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            KindGrav = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Ndim = CInt(abuf(1))
+            abuf = sr.ReadLine().Split(","c)
+            Mprop = CInt(abuf(1))
+            ' ReDim discards all previous model arrays, so the counts above must already be read.
+            ' KindElem is sized even when Ntype is below 3, and then stays all zero.
+            ReDim KindElem(Nelem)
+            ReDim NNelem(Nelem, 2)
+            ReDim NumMat(Nelem)
+            ReDim CosYBar(Nelem, 3)
+            ReDim AngleYBar(Nelem)
+            ReDim Xdata(Npoint)
+            ReDim Ydata(Npoint)
+            ReDim Zdata(Npoint)
+            ReDim Nrest(Nbound)
+            ReDim Jdirect(Nbound, 6)
+            ReDim Vdirect(Nbound, 6)
+            ReDim DataMat(Nmat, Mprop)
+            ReDim KPforce(Nforce)
+            ReDim Force(Nforce, 6)
+            ReDim KEsurf(Nsurf)
+            ReDim PnormYB(Nsurf)
+            ReDim PnormZB(Nsurf)
+            ReDim Ptang(Nsurf)
+            ReDim KPspring(Nspring, 2)
+            ReDim Cspring(Nspring, 3)
+            ReDim Fspring(Nspring, 3)
+            sr.ReadLine()
+            ' Ntype below 3 has no element-kind column, so the material number is field 1 instead of
+            ' field 2.
+            If Ntype < 3 Then
+                For ie = 1 To Nelem
                     abuf = sr.ReadLine().Split(","c)
-                    Nrest(ib) = CInt(abuf(3))
-                    abuf = sr.ReadLine().Split(","c)
-                    For k = 1 To 3
-                        h = 4 * (k - 1)
-                        Jdirect(ib, k) = CInt(abuf(h + 1))
-                        Vdirect(ib, k) = CSng(abuf(h + 3))
+                    NumMat(ie) = CInt(abuf(1))
+                    For k = 1 To 2
+                        NNelem(ie, k) = CInt(abuf(k + 1))
                     Next
-                    If Ndim > 3 Then
+                    AngleYBar(ie) = CSng(abuf(4))
+                Next
+            Else
+                For ie = 1 To Nelem
+                    abuf = sr.ReadLine().Split(","c)
+                    KindElem(ie) = CInt(abuf(1))
+                    NumMat(ie) = CInt(abuf(2))
+                    For k = 1 To 2
+                        NNelem(ie, k) = CInt(abuf(k + 2))
+                    Next
+                    AngleYBar(ie) = CSng(abuf(5))
+                Next
+            End If
+            sr.ReadLine()
+            For ip = 1 To Npoint
+                abuf = sr.ReadLine().Split(","c)
+                Xdata(ip) = CSng(abuf(1))
+                Ydata(ip) = CSng(abuf(2))
+                Zdata(ip) = CSng(abuf(3))
+            Next
+            If Nbound > 0 Then
+                ' The length of the support header selects the layout. A header shorter than 10
+                ' characters means the older layout: one line with the node in field 3, then one line
+                ' holding X, Y, Z in groups of four fields (flag at offset 1, value at offset 3), plus
+                ' a third line for rotations when Ndim > 3. A longer header, as DfileOutU writes,
+                ' means one line per support: number, node, then flag and value pairs in fields 2k and
+                ' 2k+1.
+                If Len(sr.ReadLine()) < 10 Then
+                    For ib = 1 To Nbound
                         abuf = sr.ReadLine().Split(","c)
-                        For k = 4 To Ndim
-                            h = 4 * (k - 4)
+                        Nrest(ib) = CInt(abuf(3))
+                        abuf = sr.ReadLine().Split(","c)
+                        For k = 1 To 3
+                            h = 4 * (k - 1)
                             Jdirect(ib, k) = CInt(abuf(h + 1))
                             Vdirect(ib, k) = CSng(abuf(h + 3))
                         Next
-                    End If
+                        If Ndim > 3 Then
+                            abuf = sr.ReadLine().Split(","c)
+                            For k = 4 To Ndim
+                                h = 4 * (k - 4)
+                                Jdirect(ib, k) = CInt(abuf(h + 1))
+                                Vdirect(ib, k) = CSng(abuf(h + 3))
+                            Next
+                        End If
+                    Next
+                Else
+                    For ib = 1 To Nbound
+                        abuf = sr.ReadLine().Split(","c)
+                        Nrest(ib) = CInt(abuf(1))
+                        For k = 1 To Ndim
+                            h = 2 * k
+                            Jdirect(ib, k) = CInt(abuf(h))
+                            Vdirect(ib, k) = CSng(abuf(h + 1))
+                        Next
+                    Next
+                End If
+            End If
+            sr.ReadLine()
+            For im = 1 To Nmat
+                abuf = sr.ReadLine().Split(","c)
+                For k = 1 To Mprop
+                    DataMat(im, k) = CSng(abuf(k))
                 Next
-            Else
-                For ib = 1 To Nbound
+            Next
+            ' The load, surface-load, spring and gravity sections, header included, are present only
+            ' when their count is above zero. This matches DfileOutU.
+            If Nforce > 0 Then
+                sr.ReadLine()
+                For i = 1 To Nforce
                     abuf = sr.ReadLine().Split(","c)
-                    Nrest(ib) = CInt(abuf(1))
-                    For k = 1 To Ndim
-                        h = 2 * k
-                        Jdirect(ib, k) = CInt(abuf(h))
-                        Vdirect(ib, k) = CSng(abuf(h + 1))
+                    KPforce(i) = CInt(abuf(1))
+                    For j = 1 To Ndim
+                        Force(i, j) = CSng(abuf(j + 1))
                     Next
                 Next
             End If
-        End If
-        sr.ReadLine()
-        For im = 1 To Nmat
-            abuf = sr.ReadLine().Split(","c)
-            For k = 1 To Mprop
-                DataMat(im, k) = CSng(abuf(k))
-            Next
-        Next
-        ' The load, surface-load, spring and gravity sections, header included, are present only
-        ' when their count is above zero. This matches DfileOutU.
-        If Nforce > 0 Then
-            sr.ReadLine()
-            For i = 1 To Nforce
-                abuf = sr.ReadLine().Split(","c)
-                KPforce(i) = CInt(abuf(1))
-                For j = 1 To Ndim
-                    Force(i, j) = CSng(abuf(j + 1))
+            If Nsurf > 0 Then
+                sr.ReadLine()
+                For i = 1 To Nsurf
+                    abuf = sr.ReadLine().Split(","c)
+                    KEsurf(i) = CInt(abuf(1))
+                    PnormYB(i) = CSng(abuf(2))
+                    PnormZB(i) = CSng(abuf(3))
+                    Ptang(i) = CSng(abuf(4))
                 Next
-            Next
-        End If
-        If Nsurf > 0 Then
-            sr.ReadLine()
-            For i = 1 To Nsurf
-                abuf = sr.ReadLine().Split(","c)
-                KEsurf(i) = CInt(abuf(1))
-                PnormYB(i) = CSng(abuf(2))
-                PnormZB(i) = CSng(abuf(3))
-                Ptang(i) = CSng(abuf(4))
-            Next
-        End If
-        If Nspring > 0 Then
-            sr.ReadLine()
-            For ib = 1 To Nspring
-                ' A spring row holds No., node 1, node 2, then Kx, Fsx, Ky, Fsy, Kz, Fsz. Constant
-                ' k is therefore field 2k+1, and its force is field 2k+2.
-                abuf = sr.ReadLine().Split(","c)
-                For k = 1 To 2
-                    KPspring(ib, k) = CInt(abuf(k))
+            End If
+            If Nspring > 0 Then
+                sr.ReadLine()
+                For ib = 1 To Nspring
+                    ' A spring row holds No., node 1, node 2, then Kx, Fsx, Ky, Fsy, Kz, Fsz. Constant
+                    ' k is therefore field 2k+1, and its force is field 2k+2.
+                    abuf = sr.ReadLine().Split(","c)
+                    For k = 1 To 2
+                        KPspring(ib, k) = CInt(abuf(k))
+                    Next
+                    For k = 1 To 3
+                        h = 2 * k
+                        Cspring(ib, k) = CSng(abuf(h + 1))
+                        Fspring(ib, k) = CSng(abuf(h + 2))
+                    Next
                 Next
-                For k = 1 To 3
-                    h = 2 * k
-                    Cspring(ib, k) = CSng(abuf(h + 1))
-                    Fspring(ib, k) = CSng(abuf(h + 2))
+            End If
+            ' When KindGrav is 0, GravMulti keeps its earlier values.
+            If KindGrav > 0 Then
+                sr.ReadLine()
+                abuf = sr.ReadLine().Split(","c)
+                For ib = 1 To 3
+                    ' The multipliers line has no leading number, so X, Y and Z are fields 0 to 2.
+                    GravMulti(ib) = CSng(abuf(ib - 1))
                 Next
-            Next
-        End If
-        ' When KindGrav is 0, GravMulti keeps its earlier values.
-        If KindGrav > 0 Then
-            sr.ReadLine()
-            abuf = sr.ReadLine().Split(","c)
-            For ib = 1 To 3
-                ' The multipliers line has no leading number, so X, Y and Z are fields 0 to 2.
-                GravMulti(ib) = CSng(abuf(ib - 1))
-            Next
-        End If
-        sr.Close()
+            End If
+        Finally
+            sr.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -1575,9 +1582,9 @@ Module Bars3Com
 
     ''' <summary>
     ''' Deletes the elements listed in kdels(1..nx) and every node that no surviving element uses.
-    ''' Nodes and elements are renumbered in their old order. Supports and nodal loads on removed
-    ''' nodes are dropped, as are surface loads on removed elements; the rest are pointed at the new
-    ''' numbers. Arrays keep their size and only the counts shrink.
+    ''' Nodes and elements are renumbered in their old order. Supports, nodal loads and springs on
+    ''' removed nodes are dropped, as are surface loads on removed elements; the rest are pointed at
+    ''' the new numbers. Arrays keep their size and only the counts shrink.
     ''' </summary>
     Public Sub ElemDeleteB3D(ByVal nx As Integer, ByRef kdels() As Integer)
         Dim i, np, k, ndir, nold, nnew As Integer
@@ -1690,6 +1697,24 @@ Module Bars3Com
                 End If
             Next
             Nsurf = nnew
+        End If
+        If Nspring > 0 Then
+            nnew = 0
+            For i = 1 To Nspring
+                nold = KPspring(i, 1)
+                np = KPspring(i, 2)
+                ' Node 2 is 0 for a spring to the ground, and knewP(0) stays 0.
+                If knewP(nold) > 0 And (np = 0 Or knewP(np) > 0) Then
+                    nnew += 1
+                    KPspring(nnew, 1) = knewP(nold)
+                    KPspring(nnew, 2) = knewP(np)
+                    For k = 1 To 3
+                        Cspring(nnew, k) = Cspring(i, k)
+                        Fspring(nnew, k) = Fspring(i, k)
+                    Next
+                End If
+            Next
+            Nspring = nnew
         End If
     End Sub
 

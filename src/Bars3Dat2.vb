@@ -16,7 +16,10 @@ Public Class Bars3Dat2
     ''' Which data set is shown, from 0 for elements to 6 for springs; 7 leaves the form.
     ''' </summary>
     Dim KStage As Integer
-    Dim KStageP As Integer
+    ''' <summary>
+    ''' The stage of the last paste; -1 until the first, so that no stage can undo before it.
+    ''' </summary>
+    Dim KStageP As Integer = -1
     ''' <summary>
     ''' Table bound to DataGrid1; every Store routine reads rows from it.
     ''' </summary>
@@ -1134,9 +1137,11 @@ Public Class Bars3Dat2
             If S2 = "" Then
                 Exit Sub
             Else
-                ' Fewer than three fields raises on Ss(1) or Ss(2), which ends in the error box.
+                ' Fewer than three fields raises on Ss(1) or Ss(2), which ends in the error box, and
+                ' so does a material number outside 1 to Nmat.
                 Ss = S2.Split(","c)
                 Matno = CInt(Val(Ss(0)))
+                If Matno <= 0 Or Matno > Nmat Then Throw New ArgumentOutOfRangeException()
                 Ipoly = CInt(Val(Ss(1)))
                 Dim1 = CSng(Val(Ss(2)))
             End If
@@ -1415,6 +1420,7 @@ Public Class Bars3Dat2
             Next I
             FileClose(Nfile)
         Catch Except As Exception
+            FileClose(Nfile)
             MsgBox("指定されたデータファイルが開けません！", vbOKOnly, "オープンエラー")
             Exit Sub
         End Try

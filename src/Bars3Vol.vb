@@ -184,6 +184,7 @@ Public Class Bars3Vol
         Dim MsgStr As String
         Dim IAt As Integer
         Dim StF As StreamReader
+        Dim StW As StreamWriter
 
 
         Fm = TextBox1.Text
@@ -213,12 +214,28 @@ Public Class Bars3Vol
 
         If Errcon < 0 Then
             KfileOK = 0
+            Label2.Visible = False
             MsgStr = "入力データファイルを読み込めません！"
             Call MsgBox(MsgStr, MsgBoxStyle.OkOnly, "ファイルエラー")
             Exit Sub
         End If
 
+        ' The report file is opened the same way before the calculation, so a path that cannot
+        ' be written is reported while the form can still take another.
+        Try
+            StW = New StreamWriter(Fz)
+            StW.Close()
+        Catch
+            Label2.Visible = False
+            MsgStr = "計算結果ファイルが開けません！"
+            Call MsgBox(MsgStr, MsgBoxStyle.OkOnly, "オープンエラー")
+            Exit Sub
+        End Try
+
+        ' DoEvents in CalcExe lets the form repaint, so it takes no clicks until the end.
+        Me.Enabled = False
         Call CalcExe()
+        Me.Enabled = True
 
         MsgStr = "計算が終了しました。"
         MsgStr = MsgStr & Cr & "材料番号、体積"

@@ -434,6 +434,16 @@ Public Class X3DModelOut
             MsgBox("入力データファイルを読み込めません！", , "ファイルエラー")
             Exit Sub
         End Try
+        ' The X3D file is opened the same way first, so a path that cannot be written is reported
+        ' while the form can still take another.
+        Dim stW As IO.StreamWriter
+        Try
+            stW = New System.IO.StreamWriter(Fx3d)
+            stW.Close()
+        Catch
+            MsgBox("X3Dファイルが開けません！", , "オープンエラー")
+            Exit Sub
+        End Try
         KdataChange = 0
         TmpFileOut()
 

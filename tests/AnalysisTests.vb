@@ -35,13 +35,23 @@ Public Class AnalysisTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Neither a model that DataCheck refuses nor a good model with no result file named is
+    ''' analysed; the setup form stays.
+    ''' </summary>
     <Fact>
-    Public Sub AModelThatDataCheckRefusesWritesNoResult()
+    Public Sub ARefusedModelOrResultFileRunsNoAnalysis()
         Using ui As New Ui
             Dim rep As String = Run(ui, "cross.dat")
             Assert.Equal({"データエラー"}, ui.Seen)
             Assert.False(File.Exists(rep))
-            Assert.True(Ui.Find(Of Bars3Cal1)().Visible)
+            Dim cal1 As Bars3Cal1 = Ui.Find(Of Bars3Cal1)()
+            Assert.True(cal1.Visible)
+            cal1.TextBox1.Text = Ui.Data("cantilever.dat")
+            cal1.TextBox2.Text = ""
+            cal1.Button1.PerformClick()
+            Assert.Equal({"データエラー", "オープンエラー"}, ui.Seen)
+            Assert.True(cal1.Visible)
         End Using
     End Sub
 

@@ -23,6 +23,9 @@ Public Class DataInputTests
             dat1.TextBox5.Text = "3"
             dat1.Button3.PerformClick()
             Dim dat2 As Bars3Dat2 = Ui.Find(Of Bars3Dat2)()
+            ' 取り消し before any paste has nothing to undo.
+            dat2.Button5.PerformClick()
+            Assert.Equal({"操作エラー"}, ui.Seen)
             dat2.Button1.PerformClick()
             ' Nodes: node 2 moves up to Z 1.5.
             dat2.DataGrid1(3, 1).Value = " 1.5"
@@ -30,6 +33,10 @@ Public Class DataInputTests
             dat2.Button1.PerformClick()
             Assert.Equal(3, dat2.DataGrid1.RowCount - If(dat2.DataGrid1.AllowUserToAddRows, 1, 0))
             dat2.Button1.PerformClick()
+            ' Materials: 円・正方形物性 for material 3 of 2 is refused.
+            ui.Replies.Enqueue("3,0,10")
+            dat2.Button6.PerformClick()
+            Assert.Equal({"操作エラー", "円・正方形の指定", "データエラー"}, ui.Seen)
             dat2.Button1.PerformClick()
             ' Point loads: -1 deletes the first one.
             dat2.DataGrid1(1, 0).Value = "-1"
@@ -65,6 +72,23 @@ Public Class DataInputTests
             Assert.Equal(1, Bars3Com.KdataChange)
             dat1.Button4.PerformClick()
             Assert.Equal({"要素削除", "データＯＫ"}, ui.Seen)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Element 2 of spring.dat takes node 1 with it, and so the spring from node 1 to node 2; the
+    ''' ground spring at node 2 stays, at node 2's new number 1.
+    ''' </summary>
+    <Fact>
+    Public Sub DeletingAnElementDropsOrRenumbersTheSprings()
+        Dim file As String = Ui.Data("spring.dat")
+        Using ui As New Ui
+            Dim dat1 As Bars3Dat1 = OpenDat1(ui, file)
+            ui.Replies.Enqueue("2")
+            dat1.Button5.PerformClick()
+            Assert.Equal("1", dat1.TextBox9.Text)
+            Assert.Equal({1, 0}, {Bars3Com.KPspring(1, 1), Bars3Com.KPspring(1, 2)})
+            Assert.Equal(-1000.0F, Bars3Com.Cspring(1, 2))
         End Using
     End Sub
 

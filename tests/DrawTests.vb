@@ -81,4 +81,22 @@ Public Class DrawTests
             Assert.Equal("変位倍率 2900", draw.Label6.Text)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A cantilever with no load does not move, so its deformed shape is drawn unscaled; a file
+    ''' with no displacements, such as the model itself, is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub DeformedShapeOfAStillModelAndOfAFileWithoutResults()
+        Using ui As New Ui
+            AnalysisTests.Run(ui, "noload.dat")
+            Ui.Find(Of Bars3Menu)().Button5.PerformClick()
+            Dim draw As Bars3Draw = Ui.Find(Of Bars3Draw)()
+            draw.Button2.PerformClick()
+            Assert.Equal("変位倍率 1", draw.Label6.Text)
+            draw.TextBox2.Text = draw.TextBox1.Text
+            draw.Button2.PerformClick()
+            Assert.Equal({"計算確認", "ファイルエラー"}, ui.Seen)
+        End Using
+    End Sub
 End Class

@@ -12,8 +12,15 @@ Public Class OutputTests
             Dim vol As Bars3Vol = Ui.Find(Of Bars3Vol)()
             Dim rep As String = vol.TextBox2.Text
             Assert.Equal(Bars3Com.Fm.Replace(".dat", "-Vol.rep"), rep)
+            ' With no report file named nothing is calculated, and the form stays.
+            vol.TextBox2.Text = ""
             vol.Button1.PerformClick()
-            Assert.Equal({"計算確認"}, ui.Seen)
+            Assert.Equal({"オープンエラー"}, ui.Seen)
+            Assert.True(vol.Visible)
+            Assert.False(vol.Label2.Visible)
+            vol.TextBox2.Text = rep
+            vol.Button1.PerformClick()
+            Assert.Equal({"オープンエラー", "計算確認"}, ui.Seen)
             Dim mats As List(Of Double()) = Ui.Rows(rep, "材料番号、体積、重量", 0)
             Assert.Equal({0.02, 1.54}, mats(0).Skip(1).Select(Function(v) Math.Round(v, 4)))
             Assert.Equal({0.08, 0.8}, mats(1).Skip(1).Select(Function(v) Math.Round(v, 4)))
@@ -31,6 +38,10 @@ Public Class OutputTests
             Dim x3d As X3DModelOut = Ui.Find(Of X3DModelOut)()
             Dim file As String = x3d.TextBox2.Text
             Assert.Equal(Bars3Com.Fm.Replace(".dat", ".x3d"), file)
+            x3d.TextBox2.Text = ""
+            x3d.Button1.PerformClick()
+            Assert.Equal({"オープンエラー"}, ui.Seen)
+            x3d.TextBox2.Text = file
             x3d.Button1.PerformClick()
             menu.CheckBox1.Checked = False
 
