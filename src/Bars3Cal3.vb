@@ -949,7 +949,7 @@ Public Class Bars3Cal3
         Dim zbuf(6) As Single, abuf(6) As Double
         Dim coeff, cof2, cof3, cosf2, cosf3 As Double
         Dim ay1, ay2, az1, az2 As Double
-        Dim amm As Double
+        Dim area As Double
 
         ' ResFile3 shrinks the shared extreme arrays to 0..6, so they are resized to 0..10 here
         ' before FMaxMin uses them.
@@ -985,7 +985,7 @@ Public Class Bars3Cal3
             Next i
 
             m = NumMat(ie)
-            amm = DataMat(m, 4)
+            area = DataMat(m, 4)
 
             For j = 1 To 2
                 ii = NNelem(ie, j)
@@ -1003,7 +1003,7 @@ Public Class Bars3Cal3
                 EForce(ini + 2) = abuf(2) + BarYShear(ie, j)
                 EForce(ini + 3) = abuf(3) + BarZShear(ie, j)
                 ' zbuf(0) is the axial stress: force over DataMat column 4, the area.
-                zbuf(0) = CSng(EForce(ini + 1) / amm)
+                zbuf(0) = CSng(EForce(ini + 1) / area)
                 mm = 0
                 Select Case Ntype
                     Case 2
@@ -1065,9 +1065,9 @@ Public Class Bars3Cal3
                     cosf3 = (cof2 * DataMat(m, 12) + cof3 * DataMat(m, 13)) / cosf2
                 End If
                 If Ntype = 1 Then
-                    zbuf(1) = CSng(cosf3 * coeff / amm)
+                    zbuf(1) = CSng(cosf3 * coeff / area)
                 Else
-                    zbuf(5) = CSng(cosf3 * coeff / amm)
+                    zbuf(5) = CSng(cosf3 * coeff / area)
                 End If
 
                 ForceOut(ie, ii, ini, zbuf)
@@ -1625,7 +1625,7 @@ Public Class Bars3Cal3
     ''' </summary>
     Private Sub InitialSet2(ByVal mb As Integer)
         Dim kcbuf(Npoint) As Integer
-        Dim [is] As Integer
+        Dim istart As Integer
         Dim ic As Integer
         Dim kc As Integer
         Dim ie As Integer
@@ -1692,31 +1692,31 @@ Public Class Bars3Cal3
                     End If
                 Next ic
             End If
-            [is] = 0
+            istart = 0
             For ic = ll To i
                 If kcbuf(ic) > 0 Then
-                    [is] = ic
+                    istart = ic
                     Exit For
                 End If
             Next ic
-            ' A node with no member and no two-point spring leaves [is] at 0, and the run ends
+            ' A node with no member and no two-point spring leaves istart at 0, and the run ends
             ' here through End.
-            If [is] = 0 Then
+            If istart = 0 Then
                 MsgBox("対象列が見当たらないエラーが発生しました！", MsgBoxStyle.OkOnly, "計算エラー")
                 End
             End If
 
             If Ntype < 3 Then
-                n = i - [is] + 1
+                n = i - istart + 1
                 m = m + n * Ndim * Ndim - kd
             Else
                 n = 0
                 ' In the mixed model, the column of the ii-th variable of node i holds all
-                ' variables of nodes [is] to i − 1, plus ii of its own. n totals these heights
+                ' variables of nodes istart to i − 1, plus ii of its own. n totals these heights
                 ' over the node's variables.
                 For ii = 1 To NvarP(i)
                     kd = kd + 1
-                    For ic = [is] To i
+                    For ic = istart To i
                         If ic < i Then
                             n = n + NvarP(ic)
                         Else
@@ -1775,10 +1775,10 @@ Public Class Bars3Cal3
                     End If
                 Next ic
             End If
-            [is] = 0
+            istart = 0
             For ic = ll To i
                 If kcbuf(ic) > 0 Then
-                    [is] = ic
+                    istart = ic
                     Exit For
                 End If
             Next ic
@@ -1787,7 +1787,7 @@ Public Class Bars3Cal3
             If Ntype < 3 Then
                 For k = 1 To Ndim
                     kd = kd + 1
-                    For ii = [is] To i
+                    For ii = istart To i
                         If ii = i Then
                             n = k
                         Else
@@ -1802,7 +1802,7 @@ Public Class Bars3Cal3
             Else
                 For k = 1 To NvarP(i)
                     kd = kd + 1
-                    For ii = [is] To i
+                    For ii = istart To i
                         If ii < i Then
                             m = m + NvarP(ii)
                         Else
@@ -2025,7 +2025,7 @@ label_6:
     Private Sub PnumImproveNew(ByRef mb As Integer, ByVal xbuf() As Single, _
                                   ByVal ybuf() As Single, ByVal zbuf() As Single)
         '　called by Bars3Cal3
-        Dim encenter As Single
+        Dim rlen As Single
         Dim ip As Integer
         Dim ic As Integer
         Dim ie As Integer
@@ -2035,7 +2035,7 @@ label_6:
         Dim jj As Integer
         Dim imx As Integer   ' for changing option @2000-8-27
         Dim mbs As Integer
-        Dim kbuz(3) As Integer
+        Dim kbuf(3) As Integer
         Dim kcobuf(3) As Integer
         Dim ncbufb(Npoint) As Integer
         Dim ncbuf(Npoint) As Integer
@@ -2060,11 +2060,11 @@ label_6:
         For ie = 1 To Nelem
             KdrawElem(ie) = 1
         Next ie
-        Call AxisCheck(1, Nelem, encenter, xbuf, ybuf, zbuf)
+        Call AxisCheck(1, Nelem, rlen, xbuf, ybuf, zbuf)
 
         imx = 0
         For ie = 1 To 3
-            kbuz(1) = ie
+            kbuf(1) = ie
             Select Case ie
                 Case 1
                     ix = 2
@@ -2079,13 +2079,13 @@ label_6:
             wbuf(ix) = AxisMax(ix) - AxisMin(ix)
             wbuf(iy) = AxisMax(iy) - AxisMin(iy)
             If wbuf(ix) > wbuf(iy) Then
-                kbuz(2) = ix
-                kbuz(3) = iy
+                kbuf(2) = ix
+                kbuf(3) = iy
             Else
-                kbuz(2) = iy
-                kbuz(3) = ix
+                kbuf(2) = iy
+                kbuf(3) = ix
             End If
-            Call ShellSort2(kbuz, ncbuf, xbuf, ybuf, zbuf)
+            Call ShellSort2(kbuf, ncbuf, xbuf, ybuf, zbuf)
             If (Ntype = 3) Then NvarPSet2(ncbuf, ncbufb)
             If Ntype < 3 Then
                 BandWidth2(mb, ncbuf)
@@ -2099,7 +2099,7 @@ label_6:
             If ie = 1 Or mb < imx Then ic = 1
             If ic > 0 Then
                 For j = 1 To 3
-                    kcobuf(j) = kbuz(j)
+                    kcobuf(j) = kbuf(j)
                 Next j
                 imx = mb
             End If
@@ -2107,10 +2107,10 @@ label_6:
 
         If imx < mbs Then
             For j = 1 To 3
-                kbuz(j) = kcobuf(j)
+                kbuf(j) = kcobuf(j)
             Next j
             ' The best order is sorted again because ncbuf holds the last order tried.
-            Call ShellSort2(kbuz, ncbuf, xbuf, ybuf, zbuf)
+            Call ShellSort2(kbuf, ncbuf, xbuf, ybuf, zbuf)
             If Ntype = 3 Then NvarPSet2(ncbuf, ncbufb)
             If Ntype < 3 Then
                 BandWidth2(mb, ncbuf)
@@ -2180,19 +2180,19 @@ label_6:
     End Sub
 
     ''' <summary>
-    ''' The Crate parameter here is the completed fraction (uf1) and hides the field. Remaining time
-    ''' = elapsed × rmesh / Crate. Example: 30 s elapsed, rmesh 0.75, Crate 0.25 gives 90 s.
+    ''' uf1 is the completed fraction and uf2 the rest. Remaining time = elapsed × uf2 / uf1.
+    ''' Example: 30 s elapsed, uf2 0.75, uf1 0.25 gives 90 s.
     ''' </summary>
-    Private Sub ReqTime(ByVal Crate As Single, ByVal rmesh As Single, ByVal b1 As Single)
+    Private Sub ReqTime(ByVal uf1 As Single, ByVal uf2 As Single, ByVal rsec As Single)
 
         Dim gr1 As System.Drawing.Graphics = PictureBox1.CreateGraphics()
         Dim str2 As String, timb As String = ""
 
-        If b1 < 0 Then
-            b1 = b1 + 86400.0F
+        If rsec < 0 Then
+            rsec = rsec + 86400.0F
         End If
-        b1 = b1 * rmesh / Crate
-        Call TimConv(timb, b1)
+        rsec = rsec * uf2 / uf1
+        Call TimConv(timb, rsec)
         str2 = "残り " & timb
 
         gr1.Clear(System.Drawing.Color.White)
@@ -2247,7 +2247,7 @@ label_6:
         Dim str1, str2, str3 As String
         Dim i, j, k, kk As Integer
         Dim xx As Single, xz As Integer
-        Dim VarName(6) As Single
+        Dim dispb(6) As Single
 
         ' These shared arrays shrink to 0..6 here, and ForceCalc resizes them back.
         ReDim KPfmax(6), Zfmax(6)
@@ -2299,25 +2299,25 @@ label_6:
             str1 = Str(i)
             xx = 0.0F
             For j = 1 To xz
-                VarName(j) = Tf(kk + j)
+                dispb(j) = Tf(kk + j)
                 If j < 4 Then
-                    xx = xx + VarName(j) * VarName(j)
+                    xx = xx + dispb(j) * dispb(j)
                 End If
-                str1 = str1 & ",  " & Str(VarName(j))
+                str1 = str1 & ",  " & Str(dispb(j))
             Next j
-            VarName(0) = xx
+            dispb(0) = xx
             SwK.WriteLine(str1)
             If k = 0 Then
                 For j = 0 To xz
                     KPfmax(j) = 1
-                    Zfmax(j) = VarName(j)
+                    Zfmax(j) = dispb(j)
                 Next j
                 k = 1
             Else
                 For j = 0 To xz
-                    If System.Math.Abs(VarName(j)) > System.Math.Abs(Zfmax(j)) Then
+                    If System.Math.Abs(dispb(j)) > System.Math.Abs(Zfmax(j)) Then
                         KPfmax(j) = i
-                        Zfmax(j) = VarName(j)
+                        Zfmax(j) = dispb(j)
                     End If
                 Next j
             End If
@@ -2659,7 +2659,7 @@ label_6:
         Dim gr1 As System.Drawing.Graphics = PictureBox2.CreateGraphics()
         Dim myFont As New System.Drawing.Font("ＭＳ ゴシック", 9)
         Dim myBrush As New System.Drawing.SolidBrush(System.Drawing.Color.Black)
-        Dim i, j, k, jk, ij, ik, [is], mm, kduni, kb, kvar, m2, nnc As Integer
+        Dim i, j, k, jk, ij, ik, istart, mm, kduni, kb, kvar, m2, nnc As Integer
         Dim ff, kv As Single, rm As Single, zcount As Single, uf2 As Single
         Dim qff As Double
         Dim str1, str2 As String
@@ -2690,13 +2690,13 @@ label_6:
                 ' Only rows present in both column i and column j contribute, so the sum starts at
                 ' the later of the two first rows.
                 If m2 > kb Then
-                    [is] = m2
+                    istart = m2
                 Else
-                    [is] = kb
+                    istart = kb
                 End If
                 jk = kduni + j
-                If [is] <= (j - 1) Then
-                    For k = [is] To j - 1
+                If istart <= (j - 1) Then
+                    For k = istart To j - 1
                         m2 = kduni + k
                         kvar = Idiag(k)
                         ik = ij + k
