@@ -84,7 +84,7 @@ Public Class Bars3Cal3
     ''' </summary>
     Private Sub BandWidth2(ByRef mb As Integer, ByVal kcbuf() As Integer)
         '　計算点通し番号による非ゼロのバンド幅を求める
-        '　　called by InitialSet2
+        '　　called by PnumImproveNew
         Dim ie As Integer
         Dim ic As Integer
         Dim k1 As Integer
@@ -132,7 +132,7 @@ Public Class Bars3Cal3
     ''' </summary>
     Private Sub BandWidth3(ByRef mb As Integer, ByVal kcbuf() As Integer, ByVal nvarb() As Integer)
         '　変数の順による非ゼロのバンド幅を求める
-        '　　called by InitialSet2
+        '　　called by PnumImproveNew
         Dim ie As Integer
         Dim ic As Integer
         Dim kc1 As Integer
@@ -512,7 +512,7 @@ Public Class Bars3Cal3
     ''' A zero length gives NaN or Infinity cosines, because Double division does not throw.
     ''' </summary>
     Private Sub CosCalc()
-        '   called by ForceCalc,ForceCalc2
+        '   called by Bars3Cal3_Load
         Dim i, ib, ii, ie As Integer, aval(3) As Double, len, rel As Double
 
         For ie = 1 To Nelem
@@ -521,7 +521,7 @@ Public Class Bars3Cal3
             aval(1) = Xdata(ii) - Xdata(ib)
             aval(2) = Ydata(ii) - Ydata(ib)
             aval(3) = Zdata(ii) - Zdata(ib)
-            '   2-1.附加条件による付加変位を加えて長さを計算する
+            '   附加条件による付加変位を加えて長さを計算する
             If KindDPL > 0 Then
                 ' ib and ii change here from node numbers to equation offsets, so the coordinate
                 ' differences above must come first. Tfx exists only when KindDPL > 0.
@@ -560,7 +560,7 @@ Public Class Bars3Cal3
     ''' Unit vector from aval1 to aval2 in Single precision. Coincident points give NaN.
     ''' </summary>
     Private Sub CosCalc2(ByVal aval1() As Single, ByVal aval2() As Single, ByRef acos() As Single)
-        '   called by HLoadSet,WeightLoad,YMovCal
+        '   called by SpringSet
         Dim i As Integer
         Dim len, rel As Single
         Dim work(3) As Single
@@ -730,7 +730,7 @@ Public Class Bars3Cal3
     ''' before the surface and weight loads, which add into Tf.
     ''' </summary>
     Private Sub FLoadSet()
-        '   2-2.節点集中荷重の処理
+        '   節点集中荷重の処理
         '　　called by LoadSet
         Dim i, j As Integer
         Dim indf As Integer
@@ -745,7 +745,7 @@ Public Class Bars3Cal3
     End Sub
 
     Private Sub FLoadSet2()
-        '   2-2.節点集中荷重の処理
+        '   節点集中荷重の処理
         '　　called by LoadSet
         Dim i, j, indf As Integer
 
@@ -769,7 +769,7 @@ Public Class Bars3Cal3
     Private Sub FMaxMin(ByRef ic As Integer, ByVal ie As Integer, _
                         ByVal ii As Integer, ByVal jj As Integer, ByVal zbuf() As Single)
         '   called by ForceCalc
-        '  3-3.最大最小値の設定
+        '  最大最小値の設定
         Dim j As Integer
         Dim zz As Single
 
@@ -1301,7 +1301,7 @@ Public Class Bars3Cal3
     ''' record on the same member adds to the first.
     ''' </summary>
     Private Sub HLoadSet()
-        '   2-3.表面分布荷重の処理
+        '   表面分布荷重の処理
         '　　called by LoadSet
         Dim i, j, k, ie, kk As Integer
         Dim p1, p2, p3, coee1, coee2 As Double
@@ -1399,7 +1399,7 @@ Public Class Bars3Cal3
     ''' and 0.1249583 at end 2. Kind 1 gets the end shears only.
     ''' </summary>
     Private Sub HLoadSet2()
-        '   2-3.表面分布荷重の処理
+        '   表面分布荷重の処理
         '　　called by LoadSet
         Dim i, j, k, ie, kk As Integer
         Dim coee2 As Double
@@ -1817,8 +1817,8 @@ Public Class Bars3Cal3
     End Sub
 
     Private Sub LoadSet()
-        '  2-4.外力の設定
-        '　　called by Bars3Cal3_
+        '  外力の設定
+        '　　called by Bars3Cal3_Load
 
         If Nforce > 0 Then
 
@@ -1830,7 +1830,7 @@ Public Class Bars3Cal3
 
         End If
 
-        '　　2-5.表面分布荷重の設定
+        '　　表面分布荷重の設定
         If Nsurf > 0 Then
             If Ntype < 3 Then
                 HLoadSet()
@@ -2024,7 +2024,7 @@ label_6:
     ''' </summary>
     Private Sub PnumImproveNew(ByRef mb As Integer, ByVal xbuf() As Single, _
                                   ByVal ybuf() As Single, ByVal zbuf() As Single)
-        '　called by Bars3Cal3
+        '　called by Bars3Cal3_Load
         Dim rlen As Single
         Dim ip As Integer
         Dim ic As Integer
@@ -2527,7 +2527,7 @@ label_6:
     ''' and before Solver1. With ub = 0 only the zeroing is done.
     ''' </summary>
     Private Sub RestCond(ByVal k As Integer, ByVal mb As Integer, ByVal ub As Double)
-        'called by Bars3Cal3_
+        'called by Bars3Cal3_Load
         Dim j As Integer, kj As Integer, kk As Integer
 
         If k > 1 Then
@@ -2823,8 +2823,8 @@ label_16:
     ''' its nodes. InitialSet2 counts it as a link, so its couplings lie inside the profile.
     ''' </summary>
     Private Sub SpringSet()
-        '   2-7.バネの処理
-        '　　called by Bars3Cal3_
+        '   バネの処理
+        '　　called by Bars3Cal3_Load
         Dim i, j, j1, j2, ub, kk, ka, kb As Integer
         Dim kc, ii, kdouble As Integer
         Dim sgn As Single
@@ -2832,7 +2832,7 @@ label_16:
 
         For i = 1 To Nspring
             If KPspring(i, 2) = 0 Then
-                '  2-1.バネの片端が基礎と繋がっている場合(一箇所の基礎問題)
+                '  バネの片端が基礎と繋がっている場合(一箇所の基礎問題)
                 If Ntype < 3 Then
                     kdouble = Ndim * (Kcomp(KPspring(i, 1)) - 1)
                 Else
@@ -2845,7 +2845,7 @@ label_16:
                     Tf(kdouble) = Tf(kdouble) + Fspring(i, j)
                 Next j
             Else
-                '  2-2.バネが二箇所で繋がっている場合
+                '  バネが二箇所で繋がっている場合
                 kc = KPspring(i, 1)
                 ii = KPspring(i, 2)
                 a1(1) = Xdata(kc)
@@ -2857,13 +2857,13 @@ label_16:
                 '　複数の点から点１の始点を求める
                 Call CosCalc2(a1, b1, cosu)
 
-                '   2-2-1.バネ数直角成分決定
+                '   バネ数直角成分決定
                 For j = 1 To 3
                     qa(j) = Cspring(i, 1) * cosu(j)
                     pa(j) = Fspring(i, 1) * cosu(j)
                 Next j
 
-                '   2-2-2.バネ荷重の処理
+                '   バネ荷重の処理
                 If Ntype < 3 Then
                     kc = Ndim * (Kcomp(kc) - 1)
                     ii = Ndim * (Kcomp(ii) - 1)
@@ -2879,7 +2879,7 @@ label_16:
                         kk = ii
                         sgn = -1.0F
                     End If
-                    '   2-2-2-1.バネ
+                    '   バネ
                     For j1 = 1 To 3
                         kk = kk + 1
                         ka = Idiag(kk)
@@ -2972,7 +2972,7 @@ label_120:
     ''' </summary>
     Private Function TimeLap(ByVal date1 As DateTime, ByVal date2 As DateTime) As Single
 
-        Dim ss1, ss2, ss3 As Single
+        Dim ss1, ss2 As Single
 
         ss2 = 0.0F
         If (date1.Date <> date2.Date) Then
@@ -2982,9 +2982,8 @@ label_120:
         ss1 = ss1 + 0.001 * date1.Millisecond
         ss2 = ss2 + 3600 * date2.Hour + 60 * date2.Minute + date2.Second
         ss2 = ss2 + 0.001 * date2.Millisecond
-        ss3 = ss2 - ss1
 
-        TimeLap = ss3
+        TimeLap = ss2 - ss1
     End Function
 
     ''' <summary>
@@ -3047,7 +3046,7 @@ label_120:
             aval1(1) = Xdata(k2) - Xdata(k1)
             aval1(2) = Ydata(k2) - Ydata(k1)
             aval1(3) = Zdata(k2) - Zdata(k1)
-            '   2-1.附加条件による付加変位を加えて長さを計算する
+            '   附加条件による付加変位を加えて長さを計算する
             If Ntype < 3 Then
                 k1 = Ndim * (Kcomp(k1) - 1)
                 k2 = Ndim * (Kcomp(k2) - 1)
@@ -3058,7 +3057,7 @@ label_120:
             aval1(1) = aval1(1) + Tfx(k2 + 1) - Tfx(k1 + 1)
             aval1(2) = aval1(2) + Tfx(k2 + 2) - Tfx(k1 + 2)
             aval1(3) = aval1(3) + Tfx(k2 + 3) - Tfx(k1 + 3)
-            '  2-2.震動軸を求める
+            '  震動軸を求める
             sbuf(4) = -AngleYBar(js) * fact
             ' A chord with negative z is reversed and the angle sign flipped, so the angles below
             ' see a non-negative z.
@@ -3096,7 +3095,7 @@ label_120:
                 End If
             End If
 
-            '   2-3.方向余弦を求める
+            '   方向余弦を求める
             If j = 0 Then
                 If aval1(1) = 0.0# Then
                     If aval1(2) > 0.0# Then
@@ -3117,11 +3116,11 @@ label_120:
                     If aval1(1) < 0.0# Then sbuf(3) = sbuf(3) + 3.141593F
                 End If
             End If
-            '   2-4.新しい座標系の座標をセットする
-            '   2-5.直角成分への変換マトリクス
+            '   新しい座標系の座標をセットする
+            '   直角成分への変換マトリクス
             TMatrixCos(sbuf(4), sbuf(2), sbuf(3))
 
-            '   2-6.方向余弦を与える
+            '   方向余弦を与える
             sbuf(1) = 0.0F
             sbuf(2) = 0.0F
             sbuf(3) = 1.0F
@@ -3143,8 +3142,8 @@ label_120:
     ''' when NumMat differs from the previous member.
     ''' </summary>
     Private Sub WeightLoad()
-        '   2-6.自重の処理
-        '   called by Bars3Cal3_
+        '   自重の処理
+        '   called by Bars3Cal3_Load
 
         Dim i As Integer, j As Integer, k As Integer, n As Integer
         Dim swy As Double, p1 As Double, p2 As Double, p3 As Double
@@ -3180,7 +3179,7 @@ label_120:
                         '   x軸
                         cof1 = coa * CosXBar(i, j)
 
-                        '  2-1.１軸を中心としたY軸方向の自重の処
+                        '  １軸を中心としたY軸方向の自重の処
                         If cof2 <> 0.0# Then
                             '    Y軸方向
                             ph = 0.5 * cof2
@@ -3216,7 +3215,7 @@ label_120:
                             End If
                         End If
 
-                        '  2-2.１軸を中心としたZ軸方向の自重の処理
+                        '  １軸を中心としたZ軸方向の自重の処理
                         If cof3 <> 0.0# Then
                             '    Z軸方向
                             ph = 0.5 * cof3
@@ -3252,7 +3251,7 @@ label_120:
                             End If
                         End If
 
-                        '   2-3.軸方向の集中荷重の処理
+                        '   軸方向の集中荷重の処理
                         If cof1 <> 0.0# Then
                             ph = 0.5 * cof1
                             p1 = ph * CosXBar(i, 1)
@@ -3279,8 +3278,8 @@ label_120:
     ''' with Crate as in HLoadSet2.
     ''' </summary>
     Private Sub WeightLoad2()
-        '   2-6.自重の処理
-        '   called by Bars3Cal3_
+        '   自重の処理
+        '   called by Bars3Cal3_Load
 
         Dim i As Integer, j As Integer, k As Integer, n As Integer
         Dim swy As Double, p1 As Double, p2 As Double, p3 As Double
@@ -3317,7 +3316,7 @@ label_120:
                         '   x軸
                         cof1 = coa * CosXBar(i, j)
 
-                        '  2-1.１軸を中心としたY軸方向の自重の処理
+                        '  １軸を中心としたY軸方向の自重の処理
                         If cof2 <> 0.0# Then
                             Select Case KindElem(i)
                                 Case 3
@@ -3377,7 +3376,7 @@ label_120:
                             End If
                         End If
 
-                        '  2-2.１軸を中心としたZ軸方向の自重の処理
+                        '  １軸を中心としたZ軸方向の自重の処理
                         If cof3 <> 0.0# Then
                             Select Case KindElem(i)
                                 Case 3
@@ -3437,7 +3436,7 @@ label_120:
                             End If
                         End If
 
-                        '   2-3.軸方向の集中荷重の処理
+                        '   軸方向の集中荷重の処理
                         If cof1 <> 0.0# Then
                             coez = 0.5 * cof1
                             p1 = coez * CosXBar(i, 1)
@@ -3494,7 +3493,7 @@ label_120:
 
         Call ResFile1U()
 
-        '   1-1.設定値のセット
+        '   設定値のセット
         str1 = "初期設定処理  "
         Call TimCal(1, str2)
         str1 = str1 & str2
@@ -3504,20 +3503,20 @@ label_120:
         Dim Xd(Npoint), Yd(Npoint), Zd(Npoint) As Single
         Call AxisValueTreat(Xd, Yd, Zd)
 
-        '   1-2.節点通し番号の変更
+        '   節点通し番号の変更
         Call PnumImproveNew(mb, Xd, Yd, Zd)
         Erase Xd
         Erase Yd
         Erase Zd
 
         System.Windows.Forms.Application.DoEvents()
-        '  1-3初期設定
+        '  初期設定
         Call InitialSet1()
         ' Needs mb, KRcomp and, in the mixed model, NvarP from PnumImproveNew, plus Lr from
         ' InitialSet1.
         Call InitialSet2(mb)
         Call ResFile2(mb)
-        '  1-4.計算実行
+        '  計算実行
         uf1 = 0.0F
         ' dlt1 is one pass's share of the bar, and all passes together fill 80 %. Example: NKmax =
         ' 4 gives 0.2 per pass, split 0.04 after assembly and 0.16 after the solve. The bar then
@@ -3528,23 +3527,23 @@ label_120:
         ' before RestCond moves couplings into it. SpringSet must add to Tk before RestCond clears
         ' rows.
         For k = 1 To NKmax
-            '  2-1.要素座標の計算
+            '  要素座標の計算
             Call CosCalc()
 
-            '  2-2.外力等が含まれていればSetup
+            '  外力等が含まれていればSetup
             Call LoadSet()
 
             If KindGrav > 0 Then
                 If Ntype < 3 Then
-                    '  2-3.自重の処理、常にチェックする
+                    '  自重の処理、常にチェックする
                     Call WeightLoad()
                 Else
-                    '  2-3.自重の処理、常にチェックする
+                    '  自重の処理、常にチェックする
                     Call WeightLoad2()
                 End If
             End If
 
-            '  3-1.要素計算
+            '  要素計算
             str1 = "要素計算中   "
             Call TimCal(1, str2)
             str1 = str1 & str2
@@ -3557,7 +3556,7 @@ label_120:
             For j = 1 To Nelem
                 Call ElemMatrix(j, ie)
 
-                '  2-2.保存
+                '  保存
                 Call Store()
 
                 If ic < 99 Then
@@ -3569,7 +3568,7 @@ label_120:
             Next j
 
             If Nspring > 0 Then
-                '  2-4.バネの処理
+                '  バネの処理
                 Call SpringSet()
             End If
 
@@ -3578,7 +3577,7 @@ label_120:
             zp = (1.0F - uf1) * Fw1 + uf1 * Fw2
             ProgressBar1.Value = CInt(100.0F * zp / Fw2)
 
-            '  2-5.条件の設定
+            '  条件の設定
             ' The first round captures the loads at every restrained equation, before any RestCond
             ' moves K·u of a prescribed value into them; the second round imposes the values.
             For kp = 1 To 2
@@ -3612,10 +3611,10 @@ label_120:
                 Next j
             Next kp
 
-            '  2-7.計算１
+            '  計算１
             Call Solver1()
 
-            '  2-6計算2
+            '  計算2
             Call Solver2(mb)
 
             System.Windows.Forms.Application.DoEvents()
@@ -3629,9 +3628,8 @@ label_120:
             uf2 = 1.0F - uf1
             Call ReqTime(uf1, uf2, de1)
 
-            '  4-1.誤差チェック
+            '  誤差チェック
             If NKmax > 1 Then
-                '    1.5.誤差チェック
                 de2 = 0.0#
                 de3 = 0.0#
                 For j = 1 To Nall
@@ -3641,12 +3639,12 @@ label_120:
                     If kel > de2 Then
                         de2 = kel
                     End If
-                    '    3.相対変位の比較
+                    '    相対変位の比較
                     xabs = System.Math.Abs(Tfx(j))
                     If xabs > de3 Then
                         de3 = xabs
                     End If
-                    '    4.大変形計算時の処理
+                    '    大変形計算時の処理
                     If KindDPL = 1 Then
                         ' KindDPL 1 takes the new displacements unchanged. Otherwise they are
                         ' damped, by RelaxCalc2 on the first pass and RelaxCalc after it, and the
@@ -3673,10 +3671,6 @@ label_120:
                 ' no solved displacements. The test is relative: de2 / de3 < EpsCalc. If de3 is 0
                 ' the division gives Infinity or NaN, and neither passes.
                 If k > 1 Then
-                    If k = NKmax Then
-                        '    2.収束判定
-                        zt = CSng(de2 / de3)
-                    End If
                     zt = CSng(de2 / de3)
                     If zt < EpsCalc Then
                         ncba = 1
@@ -3690,10 +3684,10 @@ label_120:
                 ' Fdirect because it is captured again. Tf is cleared only after its displacements
                 ' were copied to Tfx above.
                 If k < NKmax Then
-                    '   4.5.計算回数の上限をチェック
-                    '     4.6.新しい座標系のｾｯﾄ
+                    '   計算回数の上限をチェック
+                    '     新しい座標系のｾｯﾄ
                     Call VCosCalc2()
-                    '   1.5.初期設定
+                    '   初期設定
                     For j = 1 To Nall
                         Tf(j) = 0.0#
                     Next j
@@ -3729,17 +3723,17 @@ label_120:
 
         Next k
 
-        '  4.最終
+        '  最終
         Call ResFile3(ncba, ncv, zt)
 
-        '  4-2.応力の検討
+        '  応力の検討
         Call ForceCalc()
 
         ' Writes the extremes FMaxMin gathered in ForceCalc. ForceCalc2 comes last because it
         ' replaces the displacements in Tf.
         Call ResFile4()
 
-        '  4-3.外力の確認
+        '  外力の確認
         Call ForceCalc2(mb)
 
         '再び標準プログレスバーを表示する
