@@ -3107,13 +3107,13 @@ label_120:
                     If aval1(1) > 0.0# Then
                         sbuf(3) = 0.0F
                     Else
-                        sbuf(3) = 3.141593F
+                        sbuf(3) = Pai
                     End If
                 Else
                     ' Atan returns only one half-plane, so the addition for negative x moves the
                     ' angle to the other half.
                     sbuf(3) = CSng(System.Math.Atan(aval1(2) / aval1(1)))
-                    If aval1(1) < 0.0# Then sbuf(3) = sbuf(3) + 3.141593F
+                    If aval1(1) < 0.0# Then sbuf(3) = sbuf(3) + Pai
                 End If
             End If
             '   新しい座標系の座標をセットする

@@ -689,10 +689,10 @@ Public Class Bars3Dat2
         Dim Sa() As String
         Dim Inumx As Integer
         Dim Jnumx As Integer
-        Dim Sp() As Char = {Chr(13)}
+        Dim Sp() As Char = {ControlChars.Cr}
         ' Cells split on tab or comma, so both grid copy text and comma lists paste. A value
         ' containing a comma becomes two cells.
-        Dim Sq() As Char = {Chr(9), ","c}
+        Dim Sq() As Char = {ControlChars.Tab, ","c}
 
         ' Non-text clipboard content is refused before anything is stored.
         If Clipboard.GetDataObject().GetDataPresent(DataFormats.Text) = False Then
@@ -1107,17 +1107,15 @@ Public Class Bars3Dat2
     Private Sub SimpleSect()
         Dim S As String
         Dim S2 As String
-        Dim CrLF As String
         Dim Ss() As String
         Dim SsWTitle As String
 
-        CrLF = Chr(13) & Chr(10)
         S2 = "材料番号、形状種別、寸法をコンマ区切りで入力してください。"
-        S = S2 & CrLF
+        S = S2 & vbCrLf
         S2 = "［形状種別］0:円、1:正方形"
-        S = S & S2 & CrLF
+        S = S & S2 & vbCrLf
         S2 = "［寸法］円の直径、または正方形辺の長さ"
-        S = S & S2 & CrLF
+        S = S & S2 & vbCrLf
         Dim Idys As Integer
         Dim Idzs As Integer
         Dim Matno As Integer
@@ -1157,10 +1155,10 @@ Public Class Bars3Dat2
             ' 981.7, 98.17, 196.3.
             Case 0 '円
                 Csz = 1.333F
-                ADS = CSng(3.141593F * 0.25# * Dim1 * Dim1)
-                Iyd = CSng(3.141593F * Dim1 ^ 4 / 64.0#)
+                ADS = CSng(Pai * 0.25# * Dim1 * Dim1)
+                Iyd = CSng(Pai * Dim1 ^ 4 / 64.0#)
                 Izd = 2 * Iyd
-                Ik = CSng(3.141593F * Dim1 ^ 3 / 32.0#)
+                Ik = CSng(Pai * Dim1 ^ 3 / 32.0#)
                 ZP = 2 * Ik
             ' Square of side a: A = a², I = a⁴/12, 0.1406a⁴, a section modulus of a³/6 and
             ' 0.2082a³. Example, a = 10: 100, 833.3, 1406, 166.7, 208.2.
@@ -1205,7 +1203,7 @@ Public Class Bars3Dat2
         Inum = Matno - 1
         Jnum = DataGrid1.FirstDisplayedScrollingColumnIndex
         MDatDisp()
-        SsWTitle = "指定形状の物性データを設定しました。" & CrLF
+        SsWTitle = "指定形状の物性データを設定しました。" & vbCrLf
         MsgBox(SsWTitle, vbOKOnly, "物性設定完了")
     End Sub
     ''' <summary>

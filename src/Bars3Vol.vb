@@ -18,7 +18,7 @@ Public Class Bars3Vol
     End Sub
 
     Private Sub CalcExe()
-        Dim i As Integer, M As Integer
+        Dim i As Integer
         Dim IAt As Integer, MAt As Integer
         Dim Vbuf As Single
         Dim XSum As Single, YSum As Single, ZSum As Single
@@ -240,7 +240,7 @@ Public Class Bars3Vol
         MsgStr = "計算が終了しました。"
         MsgStr = MsgStr & Cr & "材料番号、体積"
         For IAt = 1 To Nmat
-            MsgStr = MsgStr & Chr(13) & Chr(10) & Str(IAt) & ",  " & Str(Vol(IAt))
+            MsgStr = MsgStr & vbCrLf & Str(IAt) & ",  " & Str(Vol(IAt))
         Next IAt
         Call MsgBox(MsgStr, MsgBoxStyle.OkOnly, "計算確認")
 
@@ -270,7 +270,7 @@ Public Class Bars3Vol
                 FileName(Fm, Buf)
                 ' The default report name is the name returned in Buf with "-Vol.rep" appended,
                 ' e.g. "frame" becomes "frame-Vol.rep".
-                Fz = Buf & "-Vol" & ".rep"
+                Fz = Buf & "-Vol.rep"
                 TextBox2.Text = Fz
             End If
         End If
@@ -283,7 +283,7 @@ Public Class Bars3Vol
         ' Each time, the proposed name is rebuilt from the input file, replacing the previous Fz.
         If Fm <> "" Then
             FileName(Fm, Buf)
-            Fz = Buf & "-Vol" & ".rep"
+            Fz = Buf & "-Vol.rep"
         End If
 
         KfileOK = 0

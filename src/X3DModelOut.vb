@@ -121,7 +121,7 @@ Public Class X3DModelOut
 
         ' rad is π/2, a quarter turn. An X3D cylinder lies along its local Y axis, and angle1 =
         ' heading - π/2 turns that axis about Z onto the bar's heading.
-        rad = CSng(3.141593 / 2)
+        rad = Pai / 2
         ib1 = NNelem(ie, 1)
         ib2 = NNelem(ie, 2)
         xb = CSng(0.5 * (Xdata(ib2) + Xdata(ib1)))
@@ -132,7 +132,7 @@ Public Class X3DModelOut
         Ba(2) = Ydata(ib2) - Ydata(ib1)
         Ba(3) = Zdata(ib2) - Zdata(ib1)
 
-        c = 0S
+        c = 0
         For i = 1 To 3
             c = c + Ba(i) * Ba(i)
             ' After the x and y terms, c is the squared length of the bar's projection on the XY
@@ -152,23 +152,23 @@ Public Class X3DModelOut
 
         ' A vertical bar has s = 0, but it always falls in this branch because Ba(1) = 0, so no
         ' division by s happens for it.
-        If (Ba(1) = 0S) Then
-            If (Ba(2) >= 0S) Then
+        If (Ba(1) = 0) Then
+            If (Ba(2) >= 0) Then
                 angle1 = 0
                 rotx = -1
             Else
-                angle1 = CSng(-3.141593)
+                angle1 = -Pai
                 rotx = 1
             End If
             roty = 0
-        ElseIf (Ba(1) > 0S) Then
-            If (Ba(2) = 0S) Then
+        ElseIf (Ba(1) > 0) Then
+            If (Ba(2) = 0) Then
                 angle1 = -rad
                 rotx = 0
                 roty = 1
             Else
                 ta = CSng(Math.Acos(Ba(1) / s))
-                If (Ba(2) > 0S) Then
+                If (Ba(2) > 0) Then
                     angle1 = ta - rad
                 Else
                     angle1 = -ta - rad
@@ -177,13 +177,13 @@ Public Class X3DModelOut
                 roty = Ba(1)
             End If
         Else
-            If (Ba(2) = 0S) Then
+            If (Ba(2) = 0) Then
                 angle1 = rad
                 rotx = 0
                 roty = -1
             Else
                 ta = CSng(Math.Acos(-Ba(1) / s))
-                If (Ba(2) > 0S) Then
+                If (Ba(2) > 0) Then
                     angle1 = rad - ta
                 Else
                     angle1 = rad + ta
@@ -195,7 +195,7 @@ Public Class X3DModelOut
         ' angle2 is the tilt out of the XY plane about the axis (rotx, roty, 0). For the (3, 4,
         ' 12) bar it is acos(5/13) ≈ 1.176, negated to -1.176 because z rises.
         angle2 = CSng(Math.Acos(rcBa1 / rlenb))
-        If (Ba(3) > 0S) Then angle2 = -angle2
+        If (Ba(3) > 0) Then angle2 = -angle2
 
     End Sub
     Private Sub Fx3dOut2()
@@ -210,7 +210,7 @@ Public Class X3DModelOut
         Dim str3 As String
         Dim work(3) As String
         Dim matC(3) As Single
-        Dim AxisMidle(3) As Single
+        Dim AxisMiddle(3) As Single
         Dim Red, Green, Blue As Single
 
         AxisCheck(1, Nelem, ItemMax, Xdata, Ydata, Zdata)
@@ -221,19 +221,13 @@ Public Class X3DModelOut
         For idim = 1 To 3
             ' This is minus the centre of the coordinate range on each axis, so the innermost
             ' translation moves the model's centre to the origin before it is scaled and turned.
-            AxisMidle(idim) = CSng(-0.5 * (AxisMax(idim) + AxisMin(idim)))
+            AxisMiddle(idim) = CSng(-0.5 * (AxisMax(idim) + AxisMin(idim)))
         Next idim
         'データの球を書く
         rPipe = CSng(0.015 * ItemMax)
         rPipeH = CSng(0.5 * rPipe)
         SphereR = NumTrans(rPipe)
         CylinderRH = NumTrans(rPipeH)
-
-        If (Math.Abs(rPipe) < 0.000001) Then
-            SphereR = " 0"
-        Else
-            SphereR = " " + rPipe.ToString("###.######")
-        End If
 
         ' False overwrites any existing file of that name.
         Dim wx = New System.IO.StreamWriter(Fx3d, False)
@@ -266,7 +260,7 @@ Public Class X3DModelOut
         wx.WriteLine(strIn)
         strIn = "  <Transform translation='"
         For idim = 1 To 3
-            strIn = strIn + " " + Str(AxisMidle(idim))
+            strIn = strIn + " " + Str(AxisMiddle(idim))
         Next idim
         strIn = strIn & "'>"
         wx.WriteLine(strIn)
