@@ -428,7 +428,7 @@ Public Class Bars3Dat2
             R = I - 1
             Kind = CInt(Val(Dtx.Rows(R).Item(1)))
             If Kind < 1 Or Kind > 4 Then Kind = 2
-            KindElem(I) = CInt(Kind)
+            KindElem(I) = Kind
             NumMat(I) = CInt(Val(Dtx.Rows(R).Item(2)))
             For J = 1 To 2
                 NNelem(I, J) = CInt(Val(Dtx.Rows(R).Item(J + 2)))
@@ -831,11 +831,11 @@ Public Class Bars3Dat2
                         Ncol = Jnumx + I
                         Select Case Ncol
                             Case 1
-                                Xdata(L) = CSng(Val((Sa(I))))
+                                Xdata(L) = CSng(Val(Sa(I)))
                             Case 2
-                                Ydata(L) = CSng(Val((Sa(I))))
+                                Ydata(L) = CSng(Val(Sa(I)))
                             Case 3
-                                Zdata(L) = CSng(Val((Sa(I))))
+                                Zdata(L) = CSng(Val(Sa(I)))
                         End Select
                     Next I
                 Next J
@@ -1108,7 +1108,7 @@ Public Class Bars3Dat2
         Dim S As String
         Dim S2 As String
         Dim Ss() As String
-        Dim SsWTitle As String
+        Dim Smsg As String
 
         S2 = "材料番号、形状種別、寸法をコンマ区切りで入力してください。"
         S = S2 & vbCrLf
@@ -1116,17 +1116,17 @@ Public Class Bars3Dat2
         S = S & S2 & vbCrLf
         S2 = "［寸法］円の直径、または正方形辺の長さ"
         S = S & S2 & vbCrLf
-        Dim Idys As Integer
-        Dim Idzs As Integer
+        Dim Kind As Integer
+        Dim Nb As Integer
         Dim Matno As Integer
         Dim Ipoly As Integer
         Dim Dim1 As Single
         Dim Diff As Single
-        Dim Dy As Single
+        Dim Dstep As Single
         Dim ADS As Single
         Dim Iyd As Single
-        Dim Izd As Single
-        Dim Ik As Single
+        Dim Kd As Single
+        Dim Zd As Single
         Dim Csz As Single
         Dim ZP As Single
 
@@ -1144,8 +1144,8 @@ Public Class Bars3Dat2
                 Dim1 = CSng(Val(Ss(2)))
             End If
         Catch Except As Exception
-            SsWTitle = ""
-            MsgBox(SsWTitle, vbOKOnly, "データエラー")
+            Smsg = ""
+            MsgBox(Smsg, vbOKOnly, "データエラー")
             Exit Sub
         End Try
         Diff = 0.0001F
@@ -1157,43 +1157,43 @@ Public Class Bars3Dat2
                 Csz = 1.333F
                 ADS = CSng(Pai * 0.25# * Dim1 * Dim1)
                 Iyd = CSng(Pai * Dim1 ^ 4 / 64.0#)
-                Izd = 2 * Iyd
-                Ik = CSng(Pai * Dim1 ^ 3 / 32.0#)
-                ZP = 2 * Ik
+                Kd = 2 * Iyd
+                Zd = CSng(Pai * Dim1 ^ 3 / 32.0#)
+                ZP = 2 * Zd
             ' Square of side a: A = a², I = a⁴/12, 0.1406a⁴, a section modulus of a³/6 and
             ' 0.2082a³. Example, a = 10: 100, 833.3, 1406, 166.7, 208.2.
             Case 1 '正方形
                 Csz = 3.0F / 2.0F
                 ADS = Dim1 * Dim1
                 Iyd = CSng(Dim1 ^ 4 / 12.0#)
-                Izd = CSng(0.1406 * Dim1 ^ 4)
-                Ik = CSng(Dim1 ^ 3 / 6.0)
+                Kd = CSng(0.1406 * Dim1 ^ 4)
+                Zd = CSng(Dim1 ^ 3 / 6.0)
                 ZP = CSng(0.2082 * Dim1 ^ 3)
         End Select
-        ' The rounding step is 1/10000 of the value. Iyd and Izd share the step set from Iyd, and
-        ' Ik and ZP share the step set from Ik.
-        Dy = ADS * Diff
-        Call RoundPrep(Idys, Idzs, Dy)
-        Call RoundTreat(Idys, Idzs, ADS)
-        Dy = Iyd * Diff
-        Call RoundPrep(Idys, Idzs, Dy)
-        Call RoundTreat(Idys, Idzs, Iyd)
-        Call RoundTreat(Idys, Idzs, Izd)
-        Dy = Ik * Diff
-        Call RoundPrep(Idys, Idzs, Dy)
-        Call RoundTreat(Idys, Idzs, Ik)
-        Call RoundTreat(Idys, Idzs, ZP)
+        ' The rounding step is 1/10000 of the value. Iyd and Kd share the step set from Iyd, and
+        ' Zd and ZP share the step set from Zd.
+        Dstep = ADS * Diff
+        Call RoundPrep(Kind, Nb, Dstep)
+        Call RoundTreat(Kind, Nb, ADS)
+        Dstep = Iyd * Diff
+        Call RoundPrep(Kind, Nb, Dstep)
+        Call RoundTreat(Kind, Nb, Iyd)
+        Call RoundTreat(Kind, Nb, Kd)
+        Dstep = Zd * Diff
+        Call RoundPrep(Kind, Nb, Dstep)
+        Call RoundTreat(Kind, Nb, Zd)
+        Call RoundTreat(Kind, Nb, ZP)
         '** 材料物性データの設定
         DataMat(Matno, 4) = ADS
-        ' Columns follow MDatDisp: 5 IyB, 6 IzB, 7 K (which gets Izd), 8 to 11 the four Z values,
+        ' Columns follow MDatDisp: 5 IyB, 6 IzB, 7 K (Kd), 8 to 11 the four Z values (Zd),
         ' 12 and 13 Csy and Csz, 14 Zp.
         DataMat(Matno, 5) = Iyd
         DataMat(Matno, 6) = Iyd
-        DataMat(Matno, 7) = Izd
-        DataMat(Matno, 8) = Ik
-        DataMat(Matno, 9) = Ik
-        DataMat(Matno, 10) = Ik
-        DataMat(Matno, 11) = Ik
+        DataMat(Matno, 7) = Kd
+        DataMat(Matno, 8) = Zd
+        DataMat(Matno, 9) = Zd
+        DataMat(Matno, 10) = Zd
+        DataMat(Matno, 11) = Zd
         DataMat(Matno, 12) = Csz
         DataMat(Matno, 13) = Csz
         DataMat(Matno, 14) = ZP
@@ -1203,8 +1203,8 @@ Public Class Bars3Dat2
         Inum = Matno - 1
         Jnum = DataGrid1.FirstDisplayedScrollingColumnIndex
         MDatDisp()
-        SsWTitle = "指定形状の物性データを設定しました。" & vbCrLf
-        MsgBox(SsWTitle, vbOKOnly, "物性設定完了")
+        Smsg = "指定形状の物性データを設定しました。" & vbCrLf
+        MsgBox(Smsg, vbOKOnly, "物性設定完了")
     End Sub
     ''' <summary>
     ''' Commits the current grid if anything was touched, then moves to the next stage.
@@ -1377,7 +1377,7 @@ Public Class Bars3Dat2
         Dim I As Integer
         Dim Nfile As Integer
         Dim Matno As Integer
-        Dim Diff As Single
+        Dim Tmp As Single
         Dim Anst(11) As Single
 
         S = ""
@@ -1439,18 +1439,18 @@ Public Class Bars3Dat2
         ' below.
         If MsgBox(S, MsgBoxStyle.YesNo, "解析結果の入れ換え") = MsgBoxResult.Yes Then
         Else
-            Diff = Anst(2)
+            Tmp = Anst(2)
             Anst(2) = Anst(3)
-            Anst(3) = Diff
-            Diff = Anst(4)
+            Anst(3) = Tmp
+            Tmp = Anst(4)
             Anst(4) = Anst(6)
-            Anst(6) = Diff
-            Diff = Anst(5)
+            Anst(6) = Tmp
+            Tmp = Anst(5)
             Anst(5) = Anst(7)
-            Anst(7) = Diff
-            Diff = Anst(8)
+            Anst(7) = Tmp
+            Tmp = Anst(8)
             Anst(8) = Anst(9)
-            Anst(9) = Diff
+            Anst(9) = Tmp
         End If
         ' Report items map to columns as 1→4, 3→5, 2→6, 10→7, 6, 7, 4 and 5→8 to 11, 9→12, 8→13
         ' and 11→14.
