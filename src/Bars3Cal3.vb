@@ -202,7 +202,7 @@ Public Class Bars3Cal3
     ''' </summary>
     Private Sub CoeffMatrix(ByVal istage As Integer, ByVal ie As Integer)
         '   called by ElemMatrix
-        Dim coee, coee1, coee2, coee3 As Double, amm As Double, dll As Double
+        Dim coee, coee1, coee2, coee3 As Double, amm As Double
         Dim dl2, dl3 As Double, eg, axle As Double, xll As Double
         Dim dl As Double, ai, ei As Double, ey, ez As Double
         Dim ay, ip, ga As Double
@@ -212,7 +212,6 @@ Public Class Bars3Cal3
         nmat = NumMat(ie)
         eg = DataMat(nmat, 1)
         amm = DataMat(nmat, 2)
-        dll = DataMat(nmat, 3)
         ay = DataMat(nmat, 4)
         ai = DataMat(nmat, 5)
         ip = DataMat(nmat, 6)
@@ -309,7 +308,7 @@ Public Class Bars3Cal3
 
     Private Sub CoeffMatrix2(ByVal istage As Integer, ByVal ie As Integer)
         '   called by ElemMatrix
-        Dim coeff, coeff1, coeff2, coeff3 As Double, amm As Double, dll As Double
+        Dim coeff, coeff1, coeff2, coeff3 As Double, amm As Double
         Dim dl2, dl3 As Double, eg, axle As Double, xll As Double
         Dim dl As Double, ai, ei As Double, ey, ez As Double
         Dim ay, ip, ga, ep As Double
@@ -322,7 +321,6 @@ Public Class Bars3Cal3
         nmat = NumMat(ie)
         eg = DataMat(nmat, 1)
         amm = DataMat(nmat, 2)
-        dll = DataMat(nmat, 3)
         ay = DataMat(nmat, 4)
         ai = DataMat(nmat, 5)
         ip = DataMat(nmat, 6)
@@ -2659,11 +2657,10 @@ label_6:
         Dim gr1 As System.Drawing.Graphics = PictureBox2.CreateGraphics()
         Dim myFont As New System.Drawing.Font("ＭＳ ゴシック", 9)
         Dim myBrush As New System.Drawing.SolidBrush(System.Drawing.Color.Black)
-        Dim i, j, k, jk, ij, ik, istart, mm, kduni, kb, kvar, m2, nnc As Integer
+        Dim i, j, k, jk, ij, ik, istart, mm, kduni, kb, kvar, m2 As Integer
         Dim ff, kv As Single, rm As Single, zcount As Single, uf2 As Single
         Dim qff As Double
         Dim str1, str2 As String
-        Dim ts As Date
 
         str2 = ""
         str1 = "ｿﾙﾊﾞｰ1 計算中   "
@@ -2676,8 +2673,6 @@ label_6:
         rm = 0.8F
         zcount = Nall / 10.0# - 0.001
         kv = zcount
-        nnc = 0
-        ts = Now
         For i = 2 To Nall
             kduni = Idiag(i) - i
             ' kb is the first stored row of column i. Rows above it are zero in K and stay zero in
@@ -2726,7 +2721,6 @@ label_6:
                     uf2 = 1.0F - rm
                     ff = rm * Fw1 + uf2 * Fw2
                     ProgressBar1.Value = CInt(100.0F * ff / Fw2)
-                    nnc = nnc + 1
                     kv = zcount
                 End If
             End If
@@ -3034,7 +3028,7 @@ label_120:
     Private Sub VCosCalc2()
         Dim c3 As Single, cosw As Single
         Dim aval1(3) As Single, sbuf(4) As Single
-        Dim phase As Single, fact As Single, rt As Single
+        Dim phase As Single, fact As Single
         Dim rcose As Single
         Dim i, j, js As Integer, k1, k2 As Integer
 
@@ -3081,11 +3075,6 @@ label_120:
                     j = 1
                     sbuf(3) = 0.0F
                 Else
-                    rcose = 0.0#
-                    For i = 1 To 3
-                        rcose = rcose + aval1(i) * aval1(i)
-                    Next i
-                    rt = CSng(System.Math.Sqrt(rcose))
                     rcose = 0.0#
                     For i = 1 To 2
                         rcose = rcose + aval1(i) * aval1(i)

@@ -1962,7 +1962,7 @@ Module Bars3Com
     ''' give LrD 1, 4, 10. NvarPD and LrD must already hold Npoint entries.
     ''' </summary>
     Public Sub NvarPDSet()
-        Dim i, nb, nc, ip, k, np As Integer
+        Dim i, nc, ip, k, np As Integer
         Dim nv As Integer
         For i = 1 To Npoint
             NvarPD(i) = 3
@@ -1978,11 +1978,9 @@ Module Bars3Com
         nc = 0
         For ip = 1 To Npoint
             nv = NvarPD(ip)
-            nb = 0
             LrD(ip) = nc + 1
             For k = 1 To nv
                 nc += 1
-                nb += 1
             Next
         Next
     End Sub
@@ -2623,11 +2621,6 @@ Module Bars3Com
                 kver = 1
                 thz = 0
             Else
-                hsum = 0
-                For k = 1 To 3
-                    hsum += vec(k) * vec(k)
-                Next
-                Dim rlen As Single = Math.Sqrt(hsum)
                 hsum = 0
                 For k = 1 To 2
                     hsum += vec(k) * vec(k)
