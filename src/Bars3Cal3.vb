@@ -1713,7 +1713,6 @@ Public Class Bars3Cal3
                 ' variables of nodes istart to i − 1, plus ii of its own. n totals these heights
                 ' over the node's variables.
                 For ii = 1 To NvarP(i)
-                    kd = kd + 1
                     For ic = istart To i
                         If ic < i Then
                             n = n + NvarP(ic)

@@ -775,15 +775,6 @@ Module Bars3Com
                 Exit Sub
             End If
         End If
-        If Ntype = 1 Then
-            If l < 5 And Not (l = 3) Then
-                kflag = 1
-            ElseIf l = 12 Or l = 13 Then
-                kflag = 1
-            End If
-        ElseIf l <> 3 Then
-            kflag = 1
-        End If
         ' Non-positive material values are errors. For Ntype 1, only properties 1 to 4, 12 and 13
         ' are checked. Property 3 is only required when self-weight is on (KindGrav > 0).
         For im = 1 To Nmat
