@@ -3456,7 +3456,7 @@ label_120:
         Dim myFont As New System.Drawing.Font("ＭＳ ゴシック", 9)
         Dim myBrush As New System.Drawing.SolidBrush(System.Drawing.Color.Black)
         Dim str1, str2 As String
-        Dim j, ic, ie, k, k9, ncv, kv, kd, kvar, kj, kp As Integer
+        Dim j, ic, ir, k, k9, ncv, kv, kd, kvar, kj, kp As Integer
         Dim ncba, mb As Integer
         Dim uf1, uf2, dlt1, zt As Single, zp As Single
         Dim de1, de2, de3, dkd As Double, kel As Double, xx1 As Double, xabs As Double
@@ -3539,10 +3539,10 @@ label_120:
             gr1.DrawString(str1, myFont, myBrush, 1.0F, 1.0F)
             System.Windows.Forms.Application.DoEvents()
             ic = 0
-            ie = 0
+            ir = 0
 
             For j = 1 To Nelem
-                Call ElemMatrix(j, ie)
+                Call ElemMatrix(j, ir)
 
                 '  保存
                 Call Store()
