@@ -26,7 +26,7 @@ Module Bars3Com
     Public KmouseDchange, Nsurfb As Integer
     Public Xmouse(2), Ymouse(2) As Single
     ''' <summary>
-    ''' Single-precision π, used for the half turn in VCosCalc.
+    ''' Single-precision π.
     ''' </summary>
     Public Const Pai As Single = 3.141593
 
