@@ -240,7 +240,7 @@ Public Class Bars3Vol
         MsgStr = "計算が終了しました。"
         MsgStr = MsgStr & Cr & "材料番号、体積"
         For IAt = 1 To Nmat
-            MsgStr = MsgStr & vbCrLf & Str(IAt) & ",  " & Str(Vol(IAt))
+            MsgStr = MsgStr & Cr & Str(IAt) & ",  " & Str(Vol(IAt))
         Next IAt
         Call MsgBox(MsgStr, MsgBoxStyle.OkOnly, "計算確認")
 
